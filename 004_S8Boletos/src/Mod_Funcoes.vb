@@ -1,0 +1,39 @@
+Module Mod_Funcoes
+
+#Region "Funções Enumerador"
+
+    ''' <summary>
+    ''' Gera Uma lista de códigos
+    ''' </summary>
+    ''' <param name="Enumerador"></param>
+    ''' <returns></returns>
+    Friend Function Gera_Lista_Enumerador(ByVal Enumerador As Type) As Lista_Combo
+        ' Only members with a DescriptionAttribute become items; the rest, including the enum's
+        ' own value field, are skipped, so an enum with no descriptions gives an empty list.
+        Dim Lista_Resultado As New Lista_Combo
+
+        Dim Campo As Reflection.FieldInfo
+        For Each Campo In Enumerador.GetFields
+
+            Dim Reflection_Membro_Info() As Reflection.MemberInfo = Enumerador.GetMember(Campo.Name)
+            If Not Reflection_Membro_Info Is Nothing And Reflection_Membro_Info.Length > 0 Then
+                Dim Atributos() As Object = Reflection_Membro_Info(0).GetCustomAttributes(GetType(ComponentModel.DescriptionAttribute), False)
+                If Not Atributos Is Nothing And Atributos.Length > 0 Then
+                    Dim Objeto As New Enum_Combo
+                    ' Codigo receives the attribute object itself, not a string; Nome receives its
+                    ' Description text.
+                    Objeto.Codigo = CType(Atributos(0), ComponentModel.DescriptionAttribute)
+                    Objeto.Nome = DirectCast(Atributos(0), ComponentModel.DescriptionAttribute).Description
+
+                    ' Each value is converted to Bancos, whatever enum type is passed in.
+                    Objeto.Valor = CType(Campo.GetValue(Nothing), Bancos)
+                    Lista_Resultado.Add(Objeto)
+                End If
+            End If
+        Next
+        Return Lista_Resultado
+    End Function
+
+#End Region
+
+End Module
