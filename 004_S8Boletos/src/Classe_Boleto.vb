@@ -398,9 +398,9 @@ Public NotInheritable Class Classe_Boleto
 
                 intNome = Modulo10(strAux)
 
-                ' The mod 11 digit is taken over the 23 digits, without the mod 10 digit just
-                ' computed.
-                strDV1 = intNome.ToString & Modulo11Padrao(strAux, 7).ToString
+                ' The mod 11 digit is taken over the 23 digits followed by the mod 10 digit just
+                ' computed, as for the nosso número below.
+                strDV1 = intNome.ToString & Modulo11Padrao(strAux & intNome.ToString, 7).ToString
 
                 strAux &= strDV1
 

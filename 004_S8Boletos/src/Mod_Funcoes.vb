@@ -25,8 +25,8 @@ Module Mod_Funcoes
                     Objeto.Codigo = CType(Atributos(0), ComponentModel.DescriptionAttribute)
                     Objeto.Nome = DirectCast(Atributos(0), ComponentModel.DescriptionAttribute).Description
 
-                    ' Each value is converted to Bancos, whatever enum type is passed in.
-                    Objeto.Valor = CType(Campo.GetValue(Nothing), Bancos)
+                    ' Valor keeps the member of the enum that was passed in (Bancos, Layouts).
+                    Objeto.Valor = Campo.GetValue(Nothing)
                     Lista_Resultado.Add(Objeto)
                 End If
             End If

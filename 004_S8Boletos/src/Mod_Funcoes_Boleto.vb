@@ -268,7 +268,7 @@ Module Mod_Funcoes_Boleto
         If DataVencimento = Nothing Then Return 0
         CalcResultado = DataVencimento.Subtract(DatBase)
 
-        If CalcResultado.Days < 0 AndAlso CalcResultado.Days > 9999 Then
+        If CalcResultado.Days < 0 OrElse CalcResultado.Days > 9999 Then
             Throw New Exception("Data de vencimento inválida")
         End If
 
