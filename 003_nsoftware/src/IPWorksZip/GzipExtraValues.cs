@@ -29,7 +29,7 @@ namespace nsoftware.IPWorksZip {
 				}
 				if ( lic != null ) {
 				  license =
-				    new nsoftware.core.ipz72c32v(nsoftware.core.ipz72c32e.b(nsoftware.core.j2cs.ipz72c32g.a(lic + "\u0000")));
+				    new nsoftware.core.ipz72c32v(nsoftware.core.ipz72c32e.b(nsoftware.core.j2cs.JString.Wrap(lic + "\u0000")));
 				}
 
 				// This call runs even when license is still null.

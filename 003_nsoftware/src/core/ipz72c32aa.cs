@@ -18,11 +18,11 @@ namespace nsoftware.core {
 
     ipz72c32t archiveStream = null;
 
-    protected internal j2cs.ipz72c32g bo = j2cs.ipz72c32g.a("");
+    protected internal j2cs.JString bo = j2cs.JString.Wrap("");
 
-    j2cs.ipz72c32g entryName = j2cs.ipz72c32g.a("");
+    j2cs.JString entryName = j2cs.JString.Wrap("");
 
-    j2cs.ipz72c32g filePath = j2cs.ipz72c32g.a("");
+    j2cs.JString filePath = j2cs.JString.Wrap("");
 
     long entryDate = 0;
 
@@ -41,17 +41,17 @@ namespace nsoftware.core {
     /// <summary>
     /// Name of the file as stored in the archive.
     /// </summary>
-    public j2cs.ipz72c32g i() {
-      j2cs.ipz72c32g name = entryName;
+    public j2cs.JString i() {
+      j2cs.JString name = entryName;
       return name;
     }
 
     /// <summary>
     /// Name of the file as stored in the archive.
     /// </summary>
-    public void b(j2cs.ipz72c32g name) {
+    public void b(j2cs.JString name) {
       if (s()) {
-        a(125, j2cs.ipz72c32g.a("Component is busy."));
+        a(125, j2cs.JString.Wrap("Component is busy."));
       }
       entryName = f(name);
     }
@@ -59,17 +59,17 @@ namespace nsoftware.core {
     /// <summary>
     /// Local file that is compressed, or that receives the decompressed data.
     /// </summary>
-    public j2cs.ipz72c32g j() {
-      j2cs.ipz72c32g path = filePath;
+    public j2cs.JString j() {
+      j2cs.JString path = filePath;
       return path;
     }
 
     /// <summary>
     /// Local file that is compressed, or that receives the decompressed data.
     /// </summary>
-    public void c(j2cs.ipz72c32g path) {
+    public void c(j2cs.JString path) {
       if (az == 2) {
-        a(125, j2cs.ipz72c32g.a("Component is busy."));
+        a(125, j2cs.JString.Wrap("Component is busy."));
       }
       filePath = i(path);
     }
@@ -78,14 +78,14 @@ namespace nsoftware.core {
       if (archiveStream == null) {
 
         // only open the stream when an archive file name is set
-        if (bk.b() > 0) {
+        if (bk.Length() > 0) {
           try {
-            archiveStream = new ipz72c32t(new j2cs.ipz72c32b(j2cs.ipz72c32g.a(bk)));
+            archiveStream = new ipz72c32t(new j2cs.FileInputStream(j2cs.JString.Unwrap(bk)));
           }
           catch (IOException ex) {
             try {
               if (archiveStream != null) {
-                archiveStream.q();
+                archiveStream.Close();
               }
             }
             catch (IOException ) {
@@ -115,12 +115,12 @@ namespace nsoftware.core {
     /// <summary>
     /// Sets the archive file name and closes any archive that is open.
     /// </summary>
-    public override void o(j2cs.ipz72c32g archive) {
+    public override void o(j2cs.JString archive) {
       base.o(archive);
       if (archiveStream != null) {
         try {
           try {
-            archiveStream.q();
+            archiveStream.Close();
           }
           catch (IOException ex) {
             throw new ipz72c32m(ex);
@@ -135,30 +135,30 @@ namespace nsoftware.core {
     /// <summary>
     /// Directory that extracted files are written to.
     /// </summary>
-    public void a(j2cs.ipz72c32g path) {
+    public void a(j2cs.JString path) {
       bo = i(path);
-      if (!path.b("") && !d(path)) {
-        bo = j2cs.ipz72c32g.a(j2cs.ipz72c32g.a(bo) + ipz72c32g.bd);
+      if (!path.EqualsString("") && !d(path)) {
+        bo = j2cs.JString.Wrap(j2cs.JString.Unwrap(bo) + ipz72c32g.bd);
       }
     }
 
     /// <summary>
     /// Directory that extracted files are written to.
     /// </summary>
-    public j2cs.ipz72c32g k() {
-      j2cs.ipz72c32g path = bo;
+    public j2cs.JString k() {
+      j2cs.JString path = bo;
       return path;
     }
 
     /// <exclude/>
-    protected internal bool d(j2cs.ipz72c32g path) {
+    protected internal bool d(j2cs.JString path) {
       char last;
       bool result;
-      if (path.b() == 0) {
+      if (path.Length() == 0) {
         result = false;
       }
       else {
-        last = path.b(path.b() - 1);
+        last = path.CharAt(path.Length() - 1);
         result = last == '/' || last == '\\';
       }
       return result;
@@ -168,7 +168,7 @@ namespace nsoftware.core {
     /// This property gives the modification time of the current entry.
     /// </summary>
     public long e() {
-      long time = j2cs.ipz72c32e.a(entryDate);
+      long time = j2cs.JavaDate.FromJavaTime(entryDate);
       return time;
     }
 
@@ -177,48 +177,48 @@ namespace nsoftware.core {
     /// </summary>
     public void l() {
       if (s()) {
-        a(125, j2cs.ipz72c32g.a("Component is busy."));
+        a(125, j2cs.JString.Wrap("Component is busy."));
       }
       try {
+        if (!bk.EqualsString("")) {
+          j2cs.JString archiveFull = new j2cs.JFile(j2cs.JString.Unwrap(bk)).GetAbsolutePath();
+          j2cs.JString sourceFull = new j2cs.JFile(j2cs.JString.Unwrap(filePath)).GetAbsolutePath();
+          if (archiveFull.EqualsString(j2cs.JString.Unwrap(sourceFull))) {
+            a(112, j2cs.JString.Wrap("File cannot be compressed to itself."));
+          }
+        }
         if (!o()) {
           return;
         }
-        if (!bk.b("")) {
-          j2cs.ipz72c32g archiveFull = new j2cs.ipz72c32f(j2cs.ipz72c32g.a(bk)).h();
-          j2cs.ipz72c32g sourceFull = new j2cs.ipz72c32f(j2cs.ipz72c32g.a(filePath)).h();
-          if (archiveFull.b(j2cs.ipz72c32g.a(sourceFull))) {
-            a(112, j2cs.ipz72c32g.a("File cannot be compressed to itself."));
-          }
-        }
-        bj = (int) new j2cs.ipz72c32f(j2cs.ipz72c32g.a(filePath)).f();
+        bj = (int) new j2cs.JFile(j2cs.JString.Unwrap(filePath)).Length();
         az = 2;
         base.c(0);
-        j2cs.ipz72c32d output = bk.b("") ? null : new j2cs.ipz72c32d(j2cs.ipz72c32g.a(bk));
+        j2cs.FileOutputStream output = bk.EqualsString("") ? null : new j2cs.FileOutputStream(j2cs.JString.Unwrap(bk));
         ipz72c32y writer = new ipz72c32y(output, ba, this);
-        j2cs.ipz72c32b input = new j2cs.ipz72c32b(j2cs.ipz72c32g.a(filePath));
-        if (entryName.b("")) {
+        j2cs.FileInputStream input = new j2cs.FileInputStream(j2cs.JString.Unwrap(filePath));
+        if (entryName.EqualsString("")) {
           entryName = DefaultEntryName();
         }
         writer.a(entryName);
-        writer.a(new j2cs.ipz72c32f(j2cs.ipz72c32g.a(filePath)).d());
+        writer.a(new j2cs.JFile(j2cs.JString.Unwrap(filePath)).LastModified());
         writer.b(base.l);
         byte[] buffer = new byte[ipz72c32g.bb];
         int count;
-        while ((count = input.g(buffer, 0, ipz72c32g.bb)) > 0 && !base.d) {
+        while ((count = input.Read(buffer, 0, ipz72c32g.bb)) > 0 && !base.d) {
           bi += count;
           if (!base.m) {
             a(null, 0, bk, bi);
           }
-          writer.p(buffer, 0, count);
+          writer.Write(buffer, 0, count);
           e(0);
         }
-        input.q();
-        writer.q();
+        input.Close();
+        writer.Close();
         if (output != null) {
-          output.q();
+          output.Close();
         }
         if (base.d) {
-          new j2cs.ipz72c32f(j2cs.ipz72c32g.a(bk)).e();
+          new j2cs.JFile(j2cs.JString.Unwrap(bk)).Delete();
           base.d = false;
         }
         az = 1;
@@ -263,22 +263,22 @@ namespace nsoftware.core {
     public void h() {
       base.d = false;
       if (s()) {
-        a(125, j2cs.ipz72c32g.a("Component is busy."));
+        a(125, j2cs.JString.Wrap("Component is busy."));
       }
-      if (bk.b("")) {
-        a(119, j2cs.ipz72c32g.a("A valid archive filename must be specified."));
+      if (bk.EqualsString("")) {
+        a(119, j2cs.JString.Wrap("A valid archive filename must be specified."));
       }
       try {
         bi = 0;
-        bj = (int) new j2cs.ipz72c32f(j2cs.ipz72c32g.a(bk)).f();
+        bj = (int) new j2cs.JFile(j2cs.JString.Unwrap(bk)).Length();
         OpenArchive();
         f();
         az = 3;
         base.c(entryIndex);
-        if (!bo.b("")) {
-          new j2cs.ipz72c32f(j2cs.ipz72c32g.a(bo)).g();
+        if (!bo.EqualsString("")) {
+          new j2cs.JFile(j2cs.JString.Unwrap(bo)).Mkdirs();
         }
-        j2cs.ipz72c32g target = bo.b() > 0 ? j2cs.ipz72c32g.a(bo, filePath) : filePath;
+        j2cs.JString target = bo.Length() > 0 ? j2cs.JString.Concat(bo, filePath) : filePath;
         a(target, entryName, archiveStream, archiveStream.c(), 0);
         archiveStream.h();
         archiveStream.g();
@@ -289,7 +289,7 @@ namespace nsoftware.core {
       catch (IOException ex) {
         try {
           if (archiveStream != null) {
-            archiveStream.q();
+            archiveStream.Close();
           }
         }
         catch (Exception ) {
@@ -307,10 +307,10 @@ namespace nsoftware.core {
     /// </summary>
     public void f() {
       if (s()) {
-        a(125, j2cs.ipz72c32g.a("Component is busy."));
+        a(125, j2cs.JString.Wrap("Component is busy."));
       }
-      if (bk.b("")) {
-        a(119, j2cs.ipz72c32g.a("A valid archive filename must be specified."));
+      if (bk.EqualsString("")) {
+        a(119, j2cs.JString.Wrap("A valid archive filename must be specified."));
       }
       try {
         if (!entryPrepared) {
@@ -327,7 +327,7 @@ namespace nsoftware.core {
       catch (IOException ex) {
         try {
           if (archiveStream != null) {
-            archiveStream.q();
+            archiveStream.Close();
           }
         }
         catch (IOException ) {
@@ -337,28 +337,28 @@ namespace nsoftware.core {
       }
     }
 
-    j2cs.ipz72c32g DefaultEntryName() {
-      j2cs.ipz72c32g name = j2cs.ipz72c32g.a(bk, j2cs.ipz72c32g.a(".zipped"));
-      if (!filePath.b("")) {
+    j2cs.JString DefaultEntryName() {
+      j2cs.JString name = j2cs.JString.Concat(bk, j2cs.JString.Wrap(".zipped"));
+      if (!filePath.EqualsString("")) {
         name = filePath;
       }
-      else if (bk.b() > 4 && bk.a(bk.b() - 3).Equals(".gz")) {
-        name = j2cs.ipz72c32g.a(bk.a(0, bk.b() - 3));
+      else if (bk.Length() > 4 && bk.Substring(bk.Length() - 3).Equals(".gz")) {
+        name = j2cs.JString.Wrap(bk.Substring(0, bk.Length() - 3));
       }
-      j2cs.ipz72c32g result = h(name);
+      j2cs.JString result = h(name);
       return result;
     }
 
-    j2cs.ipz72c32g DefaultOutputName() {
-      j2cs.ipz72c32g name = j2cs.ipz72c32g.a(j2cs.ipz72c32g.a(j2cs.ipz72c32g.a(bk, j2cs.ipz72c32g.a("."))) + entryIndex + ".unzipped");
-      if (!entryName.b("")) {
+    j2cs.JString DefaultOutputName() {
+      j2cs.JString name = j2cs.JString.Wrap(j2cs.JString.Unwrap(j2cs.JString.Concat(bk, j2cs.JString.Wrap("."))) + entryIndex + ".unzipped");
+      if (!entryName.EqualsString("")) {
         name = entryName;
       }
-      else if (bk.b() > 4 && bk.a(bk.b() - 3).Equals(".gz")) {
-        name = j2cs.ipz72c32g.a(bk.a(0, bk.b() - 3) + "." + entryIndex);
+      else if (bk.Length() > 4 && bk.Substring(bk.Length() - 3).Equals(".gz")) {
+        name = j2cs.JString.Wrap(bk.Substring(0, bk.Length() - 3) + "." + entryIndex);
       }
       name = h(name);
-      j2cs.ipz72c32g result = name;
+      j2cs.JString result = name;
       return result;
     }
 

@@ -4,11 +4,11 @@ namespace nsoftware.core {
 	/// parameters.
 	/// </summary>
 	interface ipz72c32ab {
-	  void a(byte[] buffer, nsoftware.core.j2cs.ipz72c32g value, long offset,
+	  void a(byte[] buffer, nsoftware.core.j2cs.JString value, long offset,
 			int length);
-	  void a(nsoftware.core.j2cs.ipz72c32g[] values, bool[] results);
-	  void a(nsoftware.core.j2cs.ipz72c32g value, int start, int length,
-			nsoftware.core.j2cs.ipz72c32g result, bool[] flags);
+	  void a(nsoftware.core.j2cs.JString[] values, bool[] results);
+	  void a(nsoftware.core.j2cs.JString value, int start, int length,
+			nsoftware.core.j2cs.JString result, bool[] flags);
 	  void a(int value);
 	  void b(int value);
 	}

@@ -6,7 +6,7 @@ using System.IO;
 using nsoftware.core.j2cs;
 
 namespace nsoftware.core {
-    internal class ipz72c32ak : j2cs.ipz72c32j {
+    internal class ipz72c32ak : j2cs.JStream {
 
     /// <exclude/>
     protected internal ipz72c32l ca;
@@ -35,7 +35,7 @@ namespace nsoftware.core {
 
 
     /// <exclude/>
-    public override void p(byte[] data, int offset, int length) {
+    public override void Write(byte[] data, int offset, int length) {
       if (d) {
         throw new IOException("Output stream was already closed.");
       }
@@ -50,7 +50,7 @@ namespace nsoftware.core {
     }
 
     /// <exclude/>
-    public override void q() {
+    public override void Close() {
       if (d) {
         return;
       }
@@ -65,7 +65,7 @@ namespace nsoftware.core {
     }
 
     /// <exclude/>
-    public override void r() {
+    public override void Flush() {
       if (d) {
         throw new IOException("Output stream was already closed.");
       }

@@ -34,7 +34,7 @@ namespace nsoftware.core {
     /// <exclude/>
     public void a() {
       byte[] larger = new byte[bs.Length * 2];
-      j2cs.ipz72c32c.a(bs, 0, larger, 0, bs.Length);
+      System.Array.Copy(bs, 0, larger, 0, bs.Length);
       bs = larger;
       f = bs.Length - 20;
     }
@@ -85,12 +85,12 @@ namespace nsoftware.core {
       }
       if (length > bu - bt) {
         length = bu - bt;
-        j2cs.ipz72c32c.a(bs, bt, buffer, offset, length);
+        System.Array.Copy(bs, bt, buffer, offset, length);
         bt = 0;
         bu = 0;
       }
       else {
-        j2cs.ipz72c32c.a(bs, bt, buffer, offset, length);
+        System.Array.Copy(bs, bt, buffer, offset, length);
         bt += length;
       }
       count = length;

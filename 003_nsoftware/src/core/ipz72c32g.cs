@@ -13,14 +13,14 @@ namespace nsoftware.core {
     internal abstract class ipz72c32g : ipz72c32w {
 
     protected internal static int bb = 4096;
-    protected internal static char bd = j2cs.ipz72c32f.a();
+    protected internal static char bd = j2cs.JFile.SeparatorChar();
     protected internal static bool be = '/' == bd;
 
     protected internal long ay = 0;
 
     protected internal int az = 0;
 
-    protected internal j2cs.ipz72c32g ba = j2cs.ipz72c32g.a("");
+    protected internal j2cs.JString ba = j2cs.JString.Wrap("");
 
     protected internal bool d = false;
 
@@ -47,7 +47,7 @@ namespace nsoftware.core {
 
     protected internal long bj = 0;
 
-    protected internal j2cs.ipz72c32g bk = j2cs.ipz72c32g.a("");
+    protected internal j2cs.JString bk = j2cs.JString.Wrap("");
 
     public ipz72c32g(Object owner) : base(owner) {
       base.d(0);
@@ -59,7 +59,7 @@ namespace nsoftware.core {
     /// <param name="code">Exception code.</param>
     /// <param name="description">Exception description.</param>
 
-    protected internal void a(int code, j2cs.ipz72c32g description) {
+    protected internal void a(int code, j2cs.JString description) {
       Cleanup();
       throw new ipz72c32m(code, description);
     }
@@ -82,7 +82,7 @@ namespace nsoftware.core {
     /// <param name="index">The index of the file.</param>
     /// <param name="file">The file in question.</param>
 
-    protected internal void a(j2cs.ipz72c32g message, int code, int index, j2cs.ipz72c32g file) {
+    protected internal void a(j2cs.JString message, int code, int index, j2cs.JString file) {
       bool[] handled = new bool[]{bg};
       a(message, code, index, file, handled);
       if (!handled[0]) {
@@ -127,7 +127,7 @@ namespace nsoftware.core {
     /// </summary>
     public void a(bool enable) {
       if (s()) {
-        a(125, j2cs.ipz72c32g.a("Component is busy."));
+        a(125, j2cs.JString.Wrap("Component is busy."));
       }
       m = enable;
     }
@@ -143,16 +143,16 @@ namespace nsoftware.core {
     /// <summary>
     /// This property specifies the character encoding used for file names in the archive.
     /// </summary>
-    protected internal void k(j2cs.ipz72c32g encoding) {
+    protected internal void k(j2cs.JString encoding) {
       ba = encoding;
     }
 
     /// <summary>
     /// This property specifies the name of the archive file.
     /// </summary>
-    public virtual void o(j2cs.ipz72c32g archive) {
+    public virtual void o(j2cs.JString archive) {
       if (s()) {
-        a(125, j2cs.ipz72c32g.a("Component is busy."));
+        a(125, j2cs.JString.Wrap("Component is busy."));
       }
       bk = archive;
     }
@@ -160,8 +160,8 @@ namespace nsoftware.core {
     /// <summary>
     /// This property specifies the name of the archive file.
     /// </summary>
-    public j2cs.ipz72c32g q() {
-      j2cs.ipz72c32g archive = bk;
+    public j2cs.JString q() {
+      j2cs.JString archive = bk;
       return archive;
     }
 
@@ -174,39 +174,39 @@ namespace nsoftware.core {
 
 
 
-    internal bool a(j2cs.ipz72c32g[] paths, int index) {
+    internal bool a(j2cs.JString[] paths, int index) {
       bool overwrite = false;
-      j2cs.ipz72c32g original = paths[0];
-      j2cs.ipz72c32f file = new j2cs.ipz72c32f(j2cs.ipz72c32g.a(paths[0]));
-      if (!file.c()) {
+      j2cs.JString original = paths[0];
+      j2cs.JFile file = new j2cs.JFile(j2cs.JString.Unwrap(paths[0]));
+      if (!file.Exists()) {
         overwrite = true;
       }
       else {
         bool[] allow = new bool[]{bf};
         a(paths, allow);
-        overwrite = !original.b(j2cs.ipz72c32g.a(paths[0])) || allow[0];
+        overwrite = !original.EqualsString(j2cs.JString.Unwrap(paths[0])) || allow[0];
       }
-      file = new j2cs.ipz72c32f(j2cs.ipz72c32g.a(paths[0]));
-      if (file.c()) {
-        if (overwrite && ((System.IO.File.GetAttributes(j2cs.ipz72c32g.a(paths[0])) & FileAttributes.ReadOnly) == FileAttributes.ReadOnly)) {
+      file = new j2cs.JFile(j2cs.JString.Unwrap(paths[0]));
+      if (file.Exists()) {
+        if (overwrite && ((System.IO.File.GetAttributes(j2cs.JString.Unwrap(paths[0])) & FileAttributes.ReadOnly) == FileAttributes.ReadOnly)) {
           if (bh) {
-            System.IO.File.SetAttributes(j2cs.ipz72c32g.a(paths[0]), System.IO.File.GetAttributes(j2cs.ipz72c32g.a(paths[0])) & ~(FileAttributes.ReadOnly));
-            file.e();
+            System.IO.File.SetAttributes(j2cs.JString.Unwrap(paths[0]), System.IO.File.GetAttributes(j2cs.JString.Unwrap(paths[0])) & ~(FileAttributes.ReadOnly));
+            file.Delete();
           }
           else {
             overwrite = false;
-            a(j2cs.ipz72c32g.a(j2cs.ipz72c32g.a(j2cs.ipz72c32g.a("File "), paths[0]), j2cs.ipz72c32g.a(" exists and is readonly.")), 112, index, paths[0]);
+            a(j2cs.JString.Concat(j2cs.JString.Concat(j2cs.JString.Wrap("File "), paths[0]), j2cs.JString.Wrap(" exists and is readonly.")), 112, index, paths[0]);
           }
         }
       }
       bool result = overwrite;
       if (overwrite) {
         try {
-          j2cs.ipz72c32d stream = new j2cs.ipz72c32d(j2cs.ipz72c32g.a(paths[0]));
-          stream.q();
+          j2cs.FileOutputStream stream = new j2cs.FileOutputStream(j2cs.JString.Unwrap(paths[0]));
+          stream.Close();
         }
         catch (IOException ex) {
-          a(j2cs.ipz72c32g.a(j2cs.ipz72c32g.a("Unable to write file: "), ipz72c32ai.a(ex)), 112, index, paths[0]);
+          a(j2cs.JString.Concat(j2cs.JString.Wrap("Unable to write file: "), ipz72c32ai.a(ex)), 112, index, paths[0]);
           result = false;
         }
       }
@@ -215,20 +215,20 @@ namespace nsoftware.core {
 
     protected internal virtual bool o() {
       if (s()) {
-        a(125, j2cs.ipz72c32g.a("Component is busy."));
+        a(125, j2cs.JString.Wrap("Component is busy."));
       }
       bi = 0;
       d = false;
       bool created, result;
-      if (bk.b("")) {
+      if (bk.EqualsString("")) {
         if (!m) {
-          a(119, j2cs.ipz72c32g.a("No output would be produced. Specify an archive or enable streaming."));
+          a(119, j2cs.JString.Wrap("No output would be produced. Specify an archive or enable streaming."));
         }
         result = true;
       }
       else {
         try {
-          j2cs.ipz72c32g[] paths = new j2cs.ipz72c32g[]{bk};
+          j2cs.JString[] paths = new j2cs.JString[]{bk};
           created = a(paths, 0);
           bk = paths[0];
           if (created) {
@@ -247,44 +247,44 @@ namespace nsoftware.core {
 
 
     /// <exclude/>
-    protected internal void e(j2cs.ipz72c32g path) {
-      j2cs.ipz72c32g directory = g(path);
-      if (directory == null || directory.b() == 0) {
+    protected internal void e(j2cs.JString path) {
+      j2cs.JString directory = g(path);
+      if (directory == null || directory.Length() == 0) {
         return;
       }
-      j2cs.ipz72c32f folder = new j2cs.ipz72c32f(j2cs.ipz72c32g.a(directory));
-      if (!folder.c()) {
-        bool created = new j2cs.ipz72c32f(j2cs.ipz72c32g.a(directory)).g();
+      j2cs.JFile folder = new j2cs.JFile(j2cs.JString.Unwrap(directory));
+      if (!folder.Exists()) {
+        bool created = new j2cs.JFile(j2cs.JString.Unwrap(directory)).Mkdirs();
         if (!created) {
-          a(113, j2cs.ipz72c32g.a("Failed to create necessary directories."));
+          a(113, j2cs.JString.Wrap("Failed to create necessary directories."));
         }
       }
     }
 
 
 
-    internal bool a(j2cs.ipz72c32g target, j2cs.ipz72c32g entryName, j2cs.ipz72c32j source, long time, int index) {
+    internal bool a(j2cs.JString target, j2cs.JString entryName, j2cs.JStream source, long time, int index) {
       bool result;
-      if (target.b("") && !m) {
+      if (target.EqualsString("") && !m) {
         result = false;
       }
       else {
-        j2cs.ipz72c32d output = null;
-        if (!target.b("")) {
-          if (!bk.b("") && new j2cs.ipz72c32f(j2cs.ipz72c32g.a(target)).h().b(j2cs.ipz72c32g.a(new j2cs.ipz72c32f(j2cs.ipz72c32g.a(bk)).h()))) {
+        j2cs.FileOutputStream output = null;
+        if (!target.EqualsString("")) {
+          if (!bk.EqualsString("") && new j2cs.JFile(j2cs.JString.Unwrap(target)).GetAbsolutePath().EqualsString(j2cs.JString.Unwrap(new j2cs.JFile(j2cs.JString.Unwrap(bk)).GetAbsolutePath()))) {
             throw new IOException("Archive may not be overwritten when decompressing.");
           }
-          j2cs.ipz72c32g[] paths = new j2cs.ipz72c32g[]{target};
+          j2cs.JString[] paths = new j2cs.JString[]{target};
           if (!a(paths, index)) {
             return false;
           }
           target = paths[0];
-          output = new j2cs.ipz72c32d(j2cs.ipz72c32g.a(target));
+          output = new j2cs.FileOutputStream(j2cs.JString.Unwrap(target));
         }
         byte[] buffer = new byte[bb];
         int count;
         bool dated;
-        while ((count = source.g(buffer, 0, buffer.Length)) > 0 && !d) {
+        while ((count = source.Read(buffer, 0, buffer.Length)) > 0 && !d) {
           if (source is ipz72c32t) {
             bi = ((ipz72c32t) source).m();
           }
@@ -298,33 +298,33 @@ namespace nsoftware.core {
             a(null, 0, entryName, bi);
           }
           if (output != null) {
-            output.p(buffer, 0, count);
+            output.Write(buffer, 0, count);
           }
           e(0);
         }
         try {
           if (!(source is ipz72c32t)) {
-            source.q();
+            source.Close();
           }
         }
         catch (ipz72c32p) {
           if (!d) {
-            a(j2cs.ipz72c32g.a("The CRC checksum is incorrect."), 1, index, target);
+            a(j2cs.JString.Wrap("The CRC checksum is incorrect."), 1, index, target);
           }
         }
-        if (!target.b("")) {
-          output.q();
+        if (!target.EqualsString("")) {
+          output.Close();
           if (d) {
             try {
-              new j2cs.ipz72c32f(j2cs.ipz72c32g.a(target)).e();
+              new j2cs.JFile(j2cs.JString.Unwrap(target)).Delete();
             }
             catch (Exception) {
             }
           }
           else {
-            dated = new j2cs.ipz72c32f(j2cs.ipz72c32g.a(target)).a(time);
+            dated = new j2cs.JFile(j2cs.JString.Unwrap(target)).SetLastModified(time);
             if (!dated) {
-              a(j2cs.ipz72c32g.a("Unable to set file date."), 2, index, target);
+              a(j2cs.JString.Wrap("Unable to set file date."), 2, index, target);
             }
           }
         }
@@ -334,24 +334,24 @@ namespace nsoftware.core {
     }
 
     /// <exclude/>
-    protected internal override j2cs.ipz72c32g i(ipz72c32j option) {
-      j2cs.ipz72c32g value;
-      if (option.a(j2cs.ipz72c32g.a("encoding"))) {
+    protected internal override j2cs.JString i(ipz72c32j option) {
+      j2cs.JString value;
+      if (option.a(j2cs.JString.Wrap("encoding"))) {
         if (option.a()) {
           value = ba;
         }
         else {
           k(option.c());
-          value = j2cs.ipz72c32g.a("");
+          value = j2cs.JString.Wrap("");
         }
       }
-      else if (option.a(j2cs.ipz72c32g.a("overwritereadonlyfiles"))) {
+      else if (option.a(j2cs.JString.Wrap("overwritereadonlyfiles"))) {
         if (option.a()) {
-          value = j2cs.ipz72c32g.a(string.Concat("", bh));
+          value = j2cs.JString.Wrap(string.Concat("", bh));
         }
         else {
           bh = option.d();
-          value = j2cs.ipz72c32g.a("");
+          value = j2cs.JString.Wrap("");
         }
       }
       else {
@@ -361,14 +361,14 @@ namespace nsoftware.core {
     }
 
     /// <exclude/>
-    public void a(byte[] data, int length, j2cs.ipz72c32g name, long position) {
+    public void a(byte[] data, int length, j2cs.JString name, long position) {
       long percent = 0;
       if (bj != 0) {
         percent = 100 * position / bj;
       }
       if (length != 0 && length < data.Length) {
         byte[] part = new byte[length];
-        j2cs.ipz72c32c.a(data, 0, part, 0, length);
+        System.Array.Copy(data, 0, part, 0, length);
         a(part, name, position, (int) percent);
       }
       else {
@@ -377,21 +377,21 @@ namespace nsoftware.core {
     }
 
     /// <exclude/>
-    protected internal virtual void a(byte[] data, j2cs.ipz72c32g name, long position, int percent) {
+    protected internal virtual void a(byte[] data, j2cs.JString name, long position, int percent) {
       if (bc != null) {
         bc.a(data, name, position, percent);
       }
     }
 
     /// <exclude/>
-    public void a(j2cs.ipz72c32g[] paths, bool[] overwrite) {
+    public void a(j2cs.JString[] paths, bool[] overwrite) {
       if (bc != null) {
         bc.a(paths, overwrite);
       }
     }
 
     /// <exclude/>
-    public void a(j2cs.ipz72c32g message, int code, int index, j2cs.ipz72c32g file, bool[] handled) {
+    public void a(j2cs.JString message, int code, int index, j2cs.JString file, bool[] handled) {
       if (bc != null) {
         bc.a(message, code, index, file, handled);
       }
@@ -413,57 +413,57 @@ namespace nsoftware.core {
 
 
     /// <exclude/>
-    protected internal j2cs.ipz72c32g i(j2cs.ipz72c32g path) {
-      j2cs.ipz72c32g result = path.a('/', bd);
+    protected internal j2cs.JString i(j2cs.JString path) {
+      j2cs.JString result = path.Replace('/', bd);
       return result;
     }
 
     /// <exclude/>
-    protected internal j2cs.ipz72c32g f(j2cs.ipz72c32g path) {
-      int colon = path.a(Convert.ToChar(':'));
+    protected internal j2cs.JString f(j2cs.JString path) {
+      int colon = path.LastIndexOf(Convert.ToChar(':'));
       if (colon != -1) {
-        path = j2cs.ipz72c32g.a(path.a(colon + 1));
+        path = j2cs.JString.Wrap(path.Substring(colon + 1));
       }
-      j2cs.ipz72c32g result = path.a(bd, '/');
+      j2cs.JString result = path.Replace(bd, '/');
       return result;
     }
 
     /// <exclude/>
-    protected internal j2cs.ipz72c32g g(j2cs.ipz72c32g path) {
+    protected internal j2cs.JString g(j2cs.JString path) {
       int separator = j(path);
-      j2cs.ipz72c32g result;
+      j2cs.JString result;
       if (separator == 0) {
-        result = j2cs.ipz72c32g.a(path.a(0, 1));
+        result = j2cs.JString.Wrap(path.Substring(0, 1));
       }
       else if (separator == -1) {
-        result = j2cs.ipz72c32g.a("");
+        result = j2cs.JString.Wrap("");
       }
-      else if (separator > 1 && path.b(separator - 1) == ':') {
-        result = j2cs.ipz72c32g.a(path.a(0, separator + 1));
+      else if (separator > 1 && path.CharAt(separator - 1) == ':') {
+        result = j2cs.JString.Wrap(path.Substring(0, separator + 1));
       }
       else {
-        result = j2cs.ipz72c32g.a(path.a(0, separator));
+        result = j2cs.JString.Wrap(path.Substring(0, separator));
       }
       return result;
     }
 
     /// <exclude/>
-    protected internal j2cs.ipz72c32g h(j2cs.ipz72c32g path) {
+    protected internal j2cs.JString h(j2cs.JString path) {
       int separator = j(path);
-      j2cs.ipz72c32g result;
+      j2cs.JString result;
       if (separator == -1) {
         result = path;
       }
       else {
-        result = j2cs.ipz72c32g.a(path.a(separator + 1));
+        result = j2cs.JString.Wrap(path.Substring(separator + 1));
       }
       return result;
     }
 
     /// <exclude/>
-    protected internal int j(j2cs.ipz72c32g path) {
-      int backslash = path.a('\\');
-      int slash = path.a('/');
+    protected internal int j(j2cs.JString path) {
+      int backslash = path.LastIndexOf('\\');
+      int slash = path.LastIndexOf('/');
       if (backslash > slash) {
         slash = backslash;
       }

@@ -81,7 +81,7 @@ namespace nsoftware.core {
       d.e();
       while (!d.h()) {
         if (Drain() <= 0 && !d.h()) {
-          throw new ipz72c32af(j2cs.ipz72c32g.a("Unable to deflate all input."));
+          throw new ipz72c32af(j2cs.JString.Wrap("Unable to deflate all input."));
         }
       }
       e.c();
