@@ -126,6 +126,7 @@ Partial Public Class Principal
             ' procedures stay in place.
             Tran.Rollback()
             B_Atualizar.Enabled = True
+            Glob_Erro = True
             Me.Cursor = Cursors.Default
             Exit Sub
         End Try
@@ -148,6 +149,7 @@ Partial Public Class Principal
             Mensagem.Text = "Erro ao apagar procedure Retorna_Sequencia_OS." & err.Message
             Tran.Rollback()
             B_Atualizar.Enabled = True
+            Glob_Erro = True
             Me.Cursor = Cursors.Default
             Exit Sub
         End Try
@@ -170,6 +172,7 @@ Partial Public Class Principal
             Mensagem.Text = "Erro ao apagar procedure Retorna_sequencia_por_Operacao." & err.Message
             Tran.Rollback()
             B_Atualizar.Enabled = True
+            Glob_Erro = True
             Me.Cursor = Cursors.Default
             Exit Sub
         End Try
@@ -192,6 +195,7 @@ Partial Public Class Principal
             Mensagem.Text = "Erro ao apagar procedure Lanca_Serv_Conta_Cliente." & err.Message
             Tran.Rollback()
             B_Atualizar.Enabled = True
+            Glob_Erro = True
             Me.Cursor = Cursors.Default
             Exit Sub
         End Try
@@ -214,6 +218,7 @@ Partial Public Class Principal
             Mensagem.Text = "Erro ao apagar procedure Inicia_Estoque_Produto." & err.Message
             Tran.Rollback()
             B_Atualizar.Enabled = True
+            Glob_Erro = True
             Me.Cursor = Cursors.Default
             Exit Sub
         End Try
@@ -236,6 +241,7 @@ Partial Public Class Principal
             Mensagem.Text = "Erro ao apagar procedure Movimenta_Estoque." & err.Message
             Tran.Rollback()
             B_Atualizar.Enabled = True
+            Glob_Erro = True
             Me.Cursor = Cursors.Default
             Exit Sub
         End Try
@@ -258,6 +264,7 @@ Partial Public Class Principal
             Mensagem.Text = "Erro ao apagar procedure Retorna_Nota." & err.Message
             Tran.Rollback()
             B_Atualizar.Enabled = True
+            Glob_Erro = True
             Me.Cursor = Cursors.Default
             Exit Sub
         End Try
@@ -280,6 +287,7 @@ Partial Public Class Principal
             Mensagem.Text = "Erro ao apagar procedure Lanca_Prod_Conta_Cliente." & err.Message
             Tran.Rollback()
             B_Atualizar.Enabled = True
+            Glob_Erro = True
             Me.Cursor = Cursors.Default
             Exit Sub
         End Try
@@ -305,6 +313,7 @@ Partial Public Class Principal
             Mensagem.Text = "Erro ao assembly Shop8_CLR_Movimento. " & err.Message
             Tran.Rollback()
             B_Atualizar.Enabled = True
+            Glob_Erro = True
             Me.Cursor = Cursors.Default
             Exit Sub
         End Try
@@ -333,8 +342,7 @@ Partial Public Class Principal
             Tran.Rollback()
             B_Atualizar.Enabled = True
             Me.Cursor = Cursors.Default
-            ' From this point on, failures also set Glob_Erro for the caller, in addition to
-            ' rolling back.
+            ' Failures set Glob_Erro for the caller, in addition to rolling back.
             Glob_Erro = True
             Exit Sub
         End Try

@@ -114,9 +114,8 @@ Partial Public Class Principal
             cm.Transaction = TrAtualiza
             cm.CommandTimeout = 300
             ' These drops have no existence test, so the six procedures and the assembly must all
-            ' exist. If any is missing, the transaction rolls back and nothing below runs. A
-            ' failed drop leaves Glob_Erro as it was, while the create and property steps below
-            ' set it to True.
+            ' exist. If any is missing, the transaction rolls back and nothing below runs. Every
+            ' failed step, drop or create, sets Glob_Erro to True.
             cm.CommandText = "  Drop procedure dbo.Abre_Dia_Caixa "
             cm.CommandType = CommandType.Text
             cm.ExecuteNonQuery()
@@ -124,6 +123,7 @@ Partial Public Class Principal
             Mensagem.Text = "Erro ao apagar procedure Abre_Dia_Caixa." & ex.Message
             TrAtualiza.Rollback()
             B_Atualizar.Enabled = True
+            Glob_Erro = True
             Cursor = Cursors.Default
             Exit Sub
         End Try
@@ -142,6 +142,7 @@ Partial Public Class Principal
             Mensagem.Text = "Erro ao apagar procedure Efetua_Lanc_Banc." & ex.Message
             TrAtualiza.Rollback()
             B_Atualizar.Enabled = True
+            Glob_Erro = True
             Cursor = Cursors.Default
             Exit Sub
         End Try
@@ -159,6 +160,7 @@ Partial Public Class Principal
             Mensagem.Text = "Erro ao apagar procedure Movimenta_Caixa." & ex.Message
             TrAtualiza.Rollback()
             B_Atualizar.Enabled = True
+            Glob_Erro = True
             Cursor = Cursors.Default
             Exit Sub
         End Try
@@ -176,6 +178,7 @@ Partial Public Class Principal
             Mensagem.Text = "Erro ao apagar procedure Retorna_Nosso_Numero_Boleto." & ex.Message
             TrAtualiza.Rollback()
             B_Atualizar.Enabled = True
+            Glob_Erro = True
             Cursor = Cursors.Default
             Exit Sub
         End Try
@@ -193,6 +196,7 @@ Partial Public Class Principal
             Mensagem.Text = "Erro ao apagar procedure Retorna_Numero_Carne." & ex.Message
             TrAtualiza.Rollback()
             B_Atualizar.Enabled = True
+            Glob_Erro = True
             Cursor = Cursors.Default
             Exit Sub
         End Try
@@ -210,6 +214,7 @@ Partial Public Class Principal
             Mensagem.Text = "Erro ao apagar procedure Retorna_Numero_Recibo." & ex.Message
             TrAtualiza.Rollback()
             B_Atualizar.Enabled = True
+            Glob_Erro = True
             Cursor = Cursors.Default
             Exit Sub
         End Try
@@ -233,6 +238,7 @@ Partial Public Class Principal
             Mensagem.Text = "Erro ao assembly Shop8_CLR_Financeiro. " & ex.Message
             TrAtualiza.Rollback()
             B_Atualizar.Enabled = True
+            Glob_Erro = True
             Cursor = Cursors.Default
             Exit Sub
         End Try
