@@ -1,23 +1,12 @@
 Public Class JanelaTests
 
-    ' A janela Principal como o My.Application do programa a cria (OnCreateMainForm), aberta.
-    Private Shared Function Abrir_Principal() As Form
-        Dim Tipo As Type = GetType(Desatualiza_CLR.Principal).Assembly.GetType("Desatualiza_CLR.My.MyApplication")
-        Dim Aplicacao As Object = Activator.CreateInstance(Tipo, True)
-        Tipo.GetMethod("OnCreateMainForm", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Aplicacao, Nothing)
-        Dim Janela As Form = Tipo.GetProperty("MainForm", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Aplicacao, Nothing)
-        Janela.Show()
-        Application.DoEvents()
-        Return Janela
-    End Function
-
     Private Shared Function Controle(ByVal Janela As Form, ByVal Nome As String) As Control
         Return Janela.Controls.Find(Nome, True)(0)
     End Function
 
     <Fact>
     Public Sub Janela_Abre_Com_Seus_Controles()
-        Dim Janela As Form = Abrir_Principal()
+        Dim Janela As Form = Servidor_SQL.Abrir_Principal(GetType(Desatualiza_CLR.Principal).Assembly)
         Try
             Assert.IsType(Of Desatualiza_CLR.Principal)(Janela)
             Assert.True(Janela.Visible)
@@ -37,7 +26,7 @@ Public Class JanelaTests
 
     <Fact>
     Public Sub Escolher_O_Outro_Banco_Limpa_A_Mensagem()
-        Dim Janela As Form = Abrir_Principal()
+        Dim Janela As Form = Servidor_SQL.Abrir_Principal(GetType(Desatualiza_CLR.Principal).Assembly)
         Try
             Controle(Janela, "Mensagem").Text = "CLR Atualizada."
             CType(Controle(Janela, "Banco_Testes"), RadioButton).Checked = True
