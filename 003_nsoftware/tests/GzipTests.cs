@@ -131,6 +131,8 @@ namespace nsoftware.Tests {
       Assert.Equal(Content(3), File.ReadAllBytes(P("out/b.txt")));
       Assert.Equal(Date, File.GetLastWriteTimeUtc(P("out/b.txt")));
       Assert.False(gz.g());
+      Assert.Throws<ipz72c32m>(() => gz.h());
+      Assert.Equal(Content(3), File.ReadAllBytes(P("out/b.txt")));
     }
 
     [Fact]

@@ -109,6 +109,9 @@ namespace nsoftware.core {
     /// Date of the member, in milliseconds since 1970.
     /// </summary>
     public long c() {
+      if (state == 0) {
+        throw new EndOfStreamException("No more entries in the archive.");
+      }
       long result = date;
       return result;
     }
