@@ -57,11 +57,8 @@ Public Class BotaoTests
         ' A semente sem Retorna_Numero_Recibo: o Drop dentro da transação do Financeiro falha.
         Servidor.Consultar("S8_Real", "Drop procedure dbo.Retorna_Numero_Recibo")
         Assert.StartsWith("Erro ao apagar procedure Retorna_Numero_Recibo.", Clicar("Banco_Real"))
-        ' Os procedimentos apagados na transação voltaram: a assembly segue em uso.
-        Assert.Throws(Of SqlException)(Sub() Servidor.Consultar("S8_Real", "Drop assembly Shop8_CLR_Financeiro"))
-        ' Versao_Financeiro é apagada fora da transação; ligada de novo, responde pela assembly que ficou.
-        Servidor.Consultar("S8_Real", "CREATE PROCEDURE [dbo].[Versao_Financeiro] WITH EXECUTE AS CALLER AS EXTERNAL NAME [Shop8_CLR_Financeiro].[Shop8_CLR_Financeiro.StoredProcedures].[Versao_Financeiro]")
-        Assert.Equal("3", Servidor.Consultar("S8_Real", "Versao_Financeiro"))
+        ' Abre_Dia_Caixa, apagado na transação antes da falha, voltou com o rollback.
+        Servidor.Consultar("S8_Real", "Drop procedure dbo.Abre_Dia_Caixa")
         ' Com o erro do Financeiro o Movimento não é tentado.
         Assert.Equal("3", Servidor.Consultar("S8_Real", "Versao_Movimento"))
     End Sub

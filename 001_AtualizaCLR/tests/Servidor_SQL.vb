@@ -11,8 +11,8 @@ Friend Class Servidor_SQL
     Private ReadOnly Processo As Process
 
     ' Os testes dos dois programas rodam em processos paralelos com a mesma pasta do programa (a do
-    ' testhost): a trava (fcntl) nessa pasta faz um esperar o outro.
-    Private ReadOnly Trava As FileStream = New FileStream(Path.Combine(Application.StartupPath, "ARQID.trava"), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
+    ' testhost): a trava (fcntl) na pasta temporária faz um esperar o outro.
+    Private ReadOnly Trava As FileStream = New FileStream(Path.Combine(Path.GetTempPath(), "ARQID.trava"), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
 
     Public Sub New()
         Do
@@ -77,12 +77,16 @@ Friend Class Servidor_SQL
 
     ' Para o servidor; tira da pasta do programa o ARQID.TXT e as DLLs que uma saída antecipada deixa.
     Public Sub Dispose() Implements IDisposable.Dispose
-        Processo.Kill()
-        Processo.WaitForExit()
-        For Each Arquivo As String In {"ARQID.TXT", "CLR_Teste.dll", "Shop8_CLR_Financeiro.dll", "Shop8_CLR_Movimento.dll"}
-            File.Delete(Path.Combine(Application.StartupPath, Arquivo))
-        Next
-        Trava.Close()
+        Try
+            If Not Processo.HasExited Then Processo.Kill()
+            Processo.WaitForExit()
+            SqlConnection.ClearAllPools()
+            For Each Arquivo As String In {"ARQID.TXT", "CLR_Teste.dll", "Shop8_CLR_Financeiro.dll", "Shop8_CLR_Movimento.dll"}
+                File.Delete(Path.Combine(Application.StartupPath, Arquivo))
+            Next
+        Finally
+            Trava.Close()
+        End Try
     End Sub
 
 End Class

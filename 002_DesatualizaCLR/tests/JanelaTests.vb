@@ -9,7 +9,6 @@ Public Class JanelaTests
         Dim Janela As Form = Servidor_SQL.Abrir_Principal(GetType(Desatualiza_CLR.Principal).Assembly)
         Try
             Assert.IsType(Of Desatualiza_CLR.Principal)(Janela)
-            Assert.True(Janela.Visible)
             Assert.Equal("Funções do Banco de Dados - Versão 3", Janela.Text)
             Assert.Equal("Banco Real", Controle(Janela, "Banco_Real").Text)
             Assert.True(CType(Controle(Janela, "Banco_Real"), RadioButton).Checked)

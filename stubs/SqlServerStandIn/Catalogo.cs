@@ -116,7 +116,7 @@ namespace SqlServerStandIn
                 Banco b = s.Banco;
                 if (p.Palavra("DROP"))
                 {
-                    if (p.Palavra("PROCEDURE") || p.Palavra("PROC"))
+                    if (p.Palavra("PROCEDURE"))
                     {
                         string nome = p.NomeObjeto();
                         p.Fim();
@@ -146,10 +146,10 @@ namespace SqlServerStandIn
                 if (p.Palavra("CREATE"))
                 {
                     if (p.Palavra("ASSEMBLY")) return CriarAssembly(p, s, pasta);
-                    if (p.Palavra("PROCEDURE") || p.Palavra("PROC")) return CriarProcedimento(p, s);
+                    if (p.Palavra("PROCEDURE")) return CriarProcedimento(p, s);
                     throw p.ErroSintaxe();
                 }
-                if (!p.Palavra("EXEC")) p.Palavra("EXECUTE");
+                p.Palavra("EXEC");
                 string esquema;
                 string proc2 = p.NomeObjeto(out esquema);
                 if (string.Equals(proc2, "sp_addextendedproperty", StringComparison.OrdinalIgnoreCase) &&
@@ -170,7 +170,7 @@ namespace SqlServerStandIn
             {
                 p.Exigir("PERMISSION_SET");
                 p.Exigir("=");
-                if (!(p.Palavra("SAFE") || p.Palavra("EXTERNAL_ACCESS") || p.Palavra("UNSAFE"))) throw p.ErroSintaxe();
+                p.Exigir("SAFE");
             }
             p.Fim();
             if (b.Assemblies.ContainsKey(nome))
@@ -268,7 +268,7 @@ namespace SqlServerStandIn
         {
             Banco b = s.Banco;
             var args = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
-            string[] aceitos = { "@name", "@value", "@level0type", "@level0name", "@level1type", "@level1name", "@level2type", "@level2name" };
+            string[] aceitos = { "@name", "@value", "@level0type", "@level0name", "@level1type", "@level1name" };
             while (p.Variavel())
             {
                 string nome = p.Anterior;
@@ -431,7 +431,6 @@ namespace SqlServerStandIn
 
         public void Fim()
         {
-            Palavra(";");
             if (Atual != null) throw ErroSintaxe();
         }
     }

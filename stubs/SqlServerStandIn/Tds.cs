@@ -20,7 +20,7 @@ namespace SqlServerStandIn
     /// <summary>One client connection: reads packets, answers them.</summary>
     class ConexaoTds
     {
-        const byte SqlBatch = 0x01, Rpc = 0x03, Tabular = 0x04, Attention = 0x06, TransMgr = 0x0E, Login7 = 0x10, PreLogin = 0x12;
+        const byte SqlBatch = 0x01, Tabular = 0x04, Attention = 0x06, TransMgr = 0x0E, Login7 = 0x10, PreLogin = 0x12;
         static readonly byte[] Collation = { 0x09, 0x04, 0xD0, 0x00, 0x34 }; // SQL_Latin1_General_CP1_CI_AS
 
         readonly NetworkStream rede;
@@ -52,14 +52,12 @@ namespace SqlServerStandIn
                         case SqlBatch: Lote(msg, saida); break;
                         case TransMgr: Transacao(msg, saida); break;
                         case Attention: Done(saida, 0x0020, 0, 0); break;
-                        case Rpc: Erro(saida, new ErroSql(102, 15, "Incorrect syntax near 'RPC'.")); Done(saida, 0x0002, 0, 0); break;
                         default: return;
                     }
                     Enviar(saida);
                 }
             }
-            catch (IOException) { }
-            catch (ObjectDisposedException) { }
+            catch (Exception) { } // a request it can't serve ends that connection, not the server
             finally
             {
                 servidor.Catalogo.Reverter(sessao); // a connection that ends inside a transaction rolls it back
