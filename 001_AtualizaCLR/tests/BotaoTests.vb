@@ -9,16 +9,16 @@ Imports System.IO
 Public Class BotaoTests
     Implements IDisposable
 
+    ' A janela antes do servidor: se ela falhar, nenhum servidor fica sem Dispose.
+    Private ReadOnly Janela As Form = Servidor_SQL.Abrir_Principal(GetType(Atualiza_CLR.Principal).Assembly)
     Private ReadOnly Servidor As New Servidor_SQL()
-    Private ReadOnly Janela As Form
-
-    Public Sub New()
-        Janela = Servidor_SQL.Abrir_Principal(GetType(Atualiza_CLR.Principal).Assembly)
-    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Janela.Close()
-        Servidor.Dispose()
+        Try
+            Janela.Close()
+        Finally
+            Servidor.Dispose()
+        End Try
     End Sub
 
     Private Function Controle(ByVal Nome As String) As Control

@@ -9,12 +9,16 @@ Imports System.IO
 Public Class BotaoTests
     Implements IDisposable
 
-    Private ReadOnly Servidor As New Servidor_SQL()
+    ' A janela antes do servidor: se ela falhar, nenhum servidor fica sem Dispose.
     Private ReadOnly Janela As Form = Servidor_SQL.Abrir_Principal(GetType(Desatualiza_CLR.Principal).Assembly)
+    Private ReadOnly Servidor As New Servidor_SQL()
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Janela.Close()
-        Servidor.Dispose()
+        Try
+            Janela.Close()
+        Finally
+            Servidor.Dispose()
+        End Try
     End Sub
 
     Private Sub Atualizar(ByVal Banco As String)
