@@ -32,6 +32,7 @@ namespace SqlServerStandIn
     class Procedimento
     {
         public string Nome, Assembly, Classe, Metodo;
+        public MethodInfo Chamada; // the method bound at CREATE PROCEDURE
         public List<string> Parametros = new List<string>(), Tipos = new List<string>();
         public List<KeyValuePair<string, string>> Propriedades = new List<KeyValuePair<string, string>>();
     }
@@ -241,6 +242,7 @@ namespace SqlServerStandIn
                 if (!TiposClr.TryGetValue(proc.Tipos[i], out aceitos) || !aceitos.Contains(t.FullName))
                     throw new ErroSql(6552, 16, "CREATE PROCEDURE for \"" + proc.Nome + "\" failed because T-SQL and CLR types for parameter \"" + proc.Parametros[i] + "\" do not match.");
             }
+            proc.Chamada = metodo;
             b.Procedimentos[proc.Nome] = proc;
             Registrar(s, () => b.Procedimentos.Remove(proc.Nome));
             return new Resultado();
@@ -256,12 +258,6 @@ namespace SqlServerStandIn
             { "bit", new[] { "System.Boolean", "System.Data.SqlTypes.SqlBoolean" } },
             { "float", new[] { "System.Double", "System.Data.SqlTypes.SqlDouble" } },
         };
-
-        static MethodInfo Metodo(Type tipo, Procedimento proc)
-        {
-            return tipo.GetMethods(BindingFlags.Public | BindingFlags.Static)
-                .FirstOrDefault(m => m.Name == proc.Metodo && m.GetParameters().Length == proc.Parametros.Count);
-        }
 
         // [EXEC] sys.sp_addextendedproperty @name=N'..', @value=N'..'|n, @level0type=N'SCHEMA', @level0name=N'dbo', @level1type=N'PROCEDURE', @level1name=N'X'
         Resultado AdicionarPropriedade(Leitor p, Sessao s)
@@ -308,7 +304,7 @@ namespace SqlServerStandIn
                 throw new ErroSql(2812, 16, "Could not find stored procedure '" + nome + "'.");
             if (proc.Parametros.Count > 0)
                 throw new ErroSql(201, 16, "Procedure or function '" + proc.Nome + "' expects parameter '" + proc.Parametros[0] + "', which was not supplied.");
-            MethodInfo m = Metodo(b.Assemblies[proc.Assembly].Carregada.GetType(proc.Classe), proc);
+            MethodInfo m = proc.Chamada;
             object r;
             try { r = m.Invoke(null, new object[0]); }
             catch (TargetInvocationException e)
@@ -335,7 +331,6 @@ namespace SqlServerStandIn
             {
                 char c = sql[i];
                 if (char.IsWhiteSpace(c)) { i++; continue; }
-                if (c == '-' && i + 1 < sql.Length && sql[i + 1] == '-') { while (i < sql.Length && sql[i] != '\n') i++; continue; }
                 int ini = i;
                 if (c == '[')
                 {

@@ -74,8 +74,9 @@ namespace SqlServerStandIn
             string pasta = AppDomain.CurrentDomain.BaseDirectory;
             foreach (string lote in Regex.Split(File.ReadAllText(arquivo, Encoding.UTF8), @"^\s*GO\s*$", RegexOptions.Multiline | RegexOptions.IgnoreCase))
             {
-                if (Regex.Replace(lote, @"--[^\n]*", "").Trim().Length > 0)
-                    Catalogo.Executar(lote, s, pasta);
+                string texto = Regex.Replace(lote, @"--[^\n]*", "");
+                if (texto.Trim().Length > 0)
+                    Catalogo.Executar(texto, s, pasta);
             }
         }
     }
