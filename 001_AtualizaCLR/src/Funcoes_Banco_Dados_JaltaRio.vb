@@ -37,6 +37,7 @@ Module Funcoes_Banco_Dados_JaltaRio
                     RS_Temp.Dispose()
                 End If
             Catch ex As Exception
+                BD.Close()
                 Retornar = "ATENÇÃO." & vbCrLf & _
                     "Houve o erro abaixo ao tentar abrir a base de dados."
 
@@ -81,7 +82,7 @@ Module Funcoes_Banco_Dados_JaltaRio
         Dim TimeOut_ARQID As String
 
         Caminho_ARQID = Pasta_Inicial
-        If Mid(Caminho_ARQID, 1) <> "\" Then Caminho_ARQID = Caminho_ARQID & "\"
+        If VB.Right(Caminho_ARQID, 1) <> "\" Then Caminho_ARQID = Caminho_ARQID & "\"
         Caminho_ARQID = Caminho_ARQID & "ARQID.TXT"
 
         If Dir(Caminho_ARQID) = "" Then   'Não achou este para abrir, então pegar do C:
@@ -99,6 +100,7 @@ Module Funcoes_Banco_Dados_JaltaRio
 
             Glob_Caminho_ARQID = Caminho_ARQID
         Catch ex As Exception
+            FileClose(1)
             VB.MsgBox("Não foi possível abrir o arquivo ARQID.TXT")
             VB.MsgBox(ex.Message)
             VB.MsgBox(ex.ToString)

@@ -280,6 +280,8 @@ Partial Public Class Principal
 
         ' Movimento is not attempted after Financeiro reports an error.
         If Glob_Erro = True Then
+            Me.B_Atualizar.Enabled = True
+            Me.Cursor = Cursors.Default
             Exit Sub
         End If
 
@@ -289,6 +291,8 @@ Partial Public Class Principal
         Recria_S8_CLR_Movimento()
 
         If Glob_Erro = True Then
+            Me.B_Atualizar.Enabled = True
+            Me.Cursor = Cursors.Default
             Exit Sub
         End If
 

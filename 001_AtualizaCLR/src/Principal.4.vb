@@ -43,7 +43,7 @@ Partial Public Class Principal
         Gravar_Assembly_S8_CLR_Financeiro()
         ' Gravar_Assembly_S8_CLR_Financeiro runs before the version check, so it runs even when
         ' the database is then found to be up to date. On failure this jumps to the end and leaves
-        ' B_Atualizar, the cursor and Glob_Atualizou_Financeiro as they were.
+        ' Glob_Atualizou_Financeiro as it was; the caller re-enables B_Atualizar and the cursor.
         If Glob_Erro = True Then
             GoTo Sair
         End If

@@ -40,8 +40,16 @@ Partial Public Class Principal
         Else
             Glob_Conexão = Funcoes_Banco_Dados_JaltaRio.Abre_ARQID("S8_Teste", Application.StartupPath(), Erro_Descricao, Erro_Status, 30)
         End If
-        Sql_Conexão.ConnectionString = Glob_Conexão
-        Sql_Conexão.Open()
+        Try
+            Sql_Conexão.ConnectionString = Glob_Conexão
+            Sql_Conexão.Open()
+        Catch ex As Exception
+            MsgBox(ex.Message)
+            Mensagem.Text = "Erro ao abrir o banco de dados  " & vbNewLine & ex.Message
+            B_Atualizar.Enabled = True
+            Me.Cursor = Cursors.Default
+            Exit Sub
+        End Try
 
         Try
             Sql_Comando.Connection = Sql_Conexão

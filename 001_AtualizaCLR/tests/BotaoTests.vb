@@ -64,6 +64,21 @@ Public Class BotaoTests
     End Sub
 
     <Fact>
+    Public Sub Erro_Ao_Gravar_A_Assembly_Do_Financeiro_Libera_O_Botao()
+        ' Uma pasta com o nome da DLL: a gravação do Financeiro falha antes da transação.
+        Dim Pasta As String = Path.Combine(Application.StartupPath, "Shop8_CLR_Financeiro.dll")
+        Directory.CreateDirectory(Pasta)
+        Try
+            Assert.StartsWith("Erro ao gravar a assembly Shop8_CLR_Financeiro.dll.", Clicar("Banco_Real"))
+            Assert.True(Controle("B_Atualizar").Enabled)
+            Assert.Equal(Cursors.Default, Janela.Cursor)
+            Assert.Equal("3", Servidor.Consultar("S8_Real", "Versao_Movimento"))
+        Finally
+            Directory.Delete(Pasta)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Resposta_Errada_Do_Teste_Para_Antes_De_Reinstalar()
         ' Quando o programa vai verificar o teste, o procedimento passa a responder outra coisa ("3").
         AddHandler Controle("Mensagem").TextChanged,

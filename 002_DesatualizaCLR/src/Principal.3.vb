@@ -221,7 +221,6 @@ Partial Public Class Principal
             End If
         Catch ex As Exception
             Mensagem.Text = "Erro ao criar Procedure. - " & ex.Message
-            SQL_Transação.Rollback()
             B_Atualizar.Enabled = True
             Me.Cursor = Cursors.Default
             Exit Sub

@@ -198,9 +198,16 @@ Partial Public Class Principal
             Glob_Conexão = Abre_ARQID("S8_Teste", Application.StartupPath, SERVIDOR, BANCO_DADOS, 30)
         End If
 
-        Conta.ConnectionString = Glob_Conexão
+        Try
+            Conta.ConnectionString = Glob_Conexão
 
-        Conta.Open()
+            Conta.Open()
+        Catch ex As Exception
+            Mensagem.Text = "Erro ao abrir o banco de dados  " & Chr(13) & Chr(10) & ex.Message
+            B_Atualizar.Enabled = True
+            Me.Cursor = Cursors.Default
+            Exit Sub
+        End Try
 
         'Consistência de Permissão
         Try

@@ -81,6 +81,17 @@ Public Class BotaoTests
     End Sub
 
     <Fact>
+    Public Sub Erro_Na_Verificacao_Depois_Do_Commit_Termina_Na_Mensagem_Do_Programa()
+        ' Quando o programa vai verificar o teste, o procedimento já não existe.
+        AddHandler Janela.Controls.Find("Mensagem", True)(0).TextChanged,
+            Sub(Rotulo As Object, e As EventArgs)
+                If CType(Rotulo, Control).Text = "Verificando teste ..." Then Servidor.Consultar("S8_Real", "drop procedure dbo.Retorna_Permissao_Teste")
+            End Sub
+        Assert.StartsWith("Erro ao criar Procedure. - ", Servidor_SQL.Clicar(Janela, "Banco_Real"))
+        Assert.True(Janela.Controls.Find("B_Atualizar", True)(0).Enabled)
+    End Sub
+
+    <Fact>
     Public Sub Senha_Errada_Termina_Na_Mensagem_Do_Programa()
         Servidor.Gravar_ARQID("errada")
         Dim Mensagem As String = Servidor_SQL.Clicar(Janela, "Banco_Real")

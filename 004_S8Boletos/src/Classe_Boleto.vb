@@ -292,6 +292,7 @@ Public NotInheritable Class Classe_Boleto
                         If strConvenio.Length > 7 Then Throw New Exception("O convênio deve possuir até 7 dígitos.")
                         If strNossoNumero.Length > 10 Then Throw New Exception("O nosso número deve possuir até 10 dígitos.")
 
+                        strConvenio = Formata_Com_Zeros(strConvenio, 7, False)
                         strNossoNumero = Formata_Com_Zeros(strNossoNumero, 10, False)
 
                         Boleto_Info.Nosso_Numero = strConvenio & strNossoNumero

@@ -353,7 +353,7 @@ Public Class Classe_Boleto_Info_Cedente
             If Retorno <> "" And UF <> "" Then Retorno += " - "
             Retorno += UF
 
-            If Retorno <> "" And Cep <> "" Then Retorno += ", "
+            If Retorno <> "" Then Retorno += ", "
             ' "CEP: " is appended even when Cep is empty, so this line is never empty; with every
             ' part empty it is "CEP: ". Centro, Recife, PE, 50000-000 gives "Centro, Recife - PE,
             ' CEP: 50000-000".

@@ -157,7 +157,7 @@ Public Class Classe_Boleto_Info_Sacado
             If Retorno <> "" And UF <> "" Then Retorno += " - "
             Retorno += UF
 
-            If Retorno <> "" And Cep <> "" Then Retorno += ", "
+            If Retorno <> "" Then Retorno += ", "
             ' "CEP: " is always appended, so with every part empty the line is "CEP: " rather than
             ' empty.
             Retorno += "CEP: " & Cep

@@ -179,6 +179,8 @@ namespace nsoftware.core {
       if (s()) {
         a(125, j2cs.JString.Wrap("Component is busy."));
       }
+      j2cs.FileOutputStream output = null;
+      j2cs.FileInputStream input = null;
       try {
         if (!bk.EqualsString("")) {
           j2cs.JString archiveFull = new j2cs.JFile(j2cs.JString.Unwrap(bk)).GetAbsolutePath();
@@ -193,9 +195,9 @@ namespace nsoftware.core {
         bj = (int) new j2cs.JFile(j2cs.JString.Unwrap(filePath)).Length();
         az = 2;
         base.c(0);
-        j2cs.FileOutputStream output = bk.EqualsString("") ? null : new j2cs.FileOutputStream(j2cs.JString.Unwrap(bk));
+        output = bk.EqualsString("") ? null : new j2cs.FileOutputStream(j2cs.JString.Unwrap(bk));
         ipz72c32y writer = new ipz72c32y(output, ba, this);
-        j2cs.FileInputStream input = new j2cs.FileInputStream(j2cs.JString.Unwrap(filePath));
+        input = new j2cs.FileInputStream(j2cs.JString.Unwrap(filePath));
         if (entryName.EqualsString("")) {
           entryName = DefaultEntryName();
         }
@@ -228,6 +230,12 @@ namespace nsoftware.core {
         a(ex);
       }
       finally {
+        if (input != null) {
+          input.Close();
+        }
+        if (output != null) {
+          output.Close();
+        }
         az = 1;
       }
     }
@@ -294,6 +302,7 @@ namespace nsoftware.core {
         }
         catch (Exception ) {
         }
+        archiveStream = null;
         a(ex);
       }
       finally {

@@ -284,32 +284,39 @@ namespace nsoftware.core {
         byte[] buffer = new byte[bb];
         int count;
         bool dated;
-        while ((count = source.Read(buffer, 0, buffer.Length)) > 0 && !d) {
-          if (source is ipz72c32t) {
-            bi = ((ipz72c32t) source).m();
-          }
-          else {
-            bi += count;
-          }
-          if (m) {
-            a(buffer, count, entryName, bi);
-          }
-          else {
-            a(null, 0, entryName, bi);
-          }
-          if (output != null) {
-            output.Write(buffer, 0, count);
-          }
-          e(0);
-        }
         try {
-          if (!(source is ipz72c32t)) {
-            source.Close();
+          while ((count = source.Read(buffer, 0, buffer.Length)) > 0 && !d) {
+            if (source is ipz72c32t) {
+              bi = ((ipz72c32t) source).m();
+            }
+            else {
+              bi += count;
+            }
+            if (m) {
+              a(buffer, count, entryName, bi);
+            }
+            else {
+              a(null, 0, entryName, bi);
+            }
+            if (output != null) {
+              output.Write(buffer, 0, count);
+            }
+            e(0);
+          }
+          try {
+            if (!(source is ipz72c32t)) {
+              source.Close();
+            }
+          }
+          catch (ipz72c32p) {
+            if (!d) {
+              a(j2cs.JString.Wrap("The CRC checksum is incorrect."), 1, index, target);
+            }
           }
         }
-        catch (ipz72c32p) {
-          if (!d) {
-            a(j2cs.JString.Wrap("The CRC checksum is incorrect."), 1, index, target);
+        finally {
+          if (output != null) {
+            output.Close();
           }
         }
         if (!target.EqualsString("")) {
