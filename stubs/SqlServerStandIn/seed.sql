@@ -1,7 +1,8 @@
 -- Stand-in for SQL Server: the seed that SqlServerStandIn runs at start (--seed). It installs
 -- version 3 of Shop8_CLR_Financeiro and Shop8_CLR_Movimento with all their procedures and
--- extended properties, with the statements DesatualizaCLR sends (002_DesatualizaCLR/src/Principal.4.vb
--- and Principal.2.vb). The DLLs (built with Versao=3) lie beside this file; batches end at GO.
+-- extended properties, with the statements DesatualizaCLR sends (002_DesatualizaCLR/src/
+-- Principal.Recria_S8_CLR_Financeiro.vb and Principal.Recria_S8_CLR_Movimento.vb). The DLLs
+-- (built with Versao=3) lie beside this file; batches end at GO.
 
 Create ASSEMBLY Shop8_CLR_Financeiro FROM 'Shop8_CLR_Financeiro.dll' WITH PERMISSION_SET=SAFE
 GO

@@ -17,7 +17,7 @@ Partial Public Class Principal
 
     End Sub
 
-    Private Sub B_Atualizar_Financeiro_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles B_Atualizar.Click
+    Private Sub B_Atualizar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles B_Atualizar.Click
 
         Dim SQL_Conexão As New SqlClient.SqlConnection
         Dim SQL_Comando As New SqlClient.SqlCommand
