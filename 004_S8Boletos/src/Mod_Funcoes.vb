@@ -22,7 +22,7 @@ Module Mod_Funcoes
                     Dim Objeto As New Enum_Combo
                     ' Codigo receives the attribute object itself, not a string; Nome receives its
                     ' Description text.
-                    Objeto.Codigo = CType(Atributos(0), ComponentModel.DescriptionAttribute)
+                    Objeto.Codigo = Atributos(0)
                     Objeto.Nome = DirectCast(Atributos(0), ComponentModel.DescriptionAttribute).Description
 
                     ' Valor keeps the member of the enum that was passed in (Bancos, Layouts).
