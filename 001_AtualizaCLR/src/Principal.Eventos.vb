@@ -21,13 +21,13 @@ Partial Public Class Principal
 
         Dim Cn As New SqlClient.SqlConnection
         Dim Comando As New SqlClient.SqlCommand
-        Dim a, b As String
+        Dim Senha, Nome_Servidor As String
         Dim erro1 As Integer
         Dim Aux As String
         Dim a1 As Boolean = False
 
-        a = ""
-        b = ""
+        Senha = ""
+        Nome_Servidor = ""
 
         Mensagem.Text = ""
         B_Atualizar.Enabled = False
@@ -39,10 +39,10 @@ Partial Public Class Principal
 
         ' Banco_Testes selects the S8_Teste entry instead.
         If Banco_Real.Checked = True Then
-            Glob_Conexão = Abre_ARQID("S8_Real", Application.StartupPath, a, b, 30)
+            Glob_Conexão = Abre_ARQID("S8_Real", Application.StartupPath, Senha, Nome_Servidor, 30)
 
         Else
-            Glob_Conexão = Abre_ARQID("S8_Teste", Application.StartupPath, a, b, 30)
+            Glob_Conexão = Abre_ARQID("S8_Teste", Application.StartupPath, Senha, Nome_Servidor, 30)
         End If
 
 

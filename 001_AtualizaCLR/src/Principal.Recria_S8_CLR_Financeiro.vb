@@ -21,8 +21,8 @@ Partial Public Class Principal
 
         Dim cn As New SqlClient.SqlConnection
         Dim cm As New SqlClient.SqlCommand
-        Dim Servidor As String = ""
-        Dim Caminho As String = ""
+        Dim Senha As String = ""
+        Dim Nome_Servidor As String = ""
         Dim Strsql, QualVersao As String
         Dim Erro As Boolean = False
         Dim TrAtualiza As SqlTransaction
@@ -31,9 +31,9 @@ Partial Public Class Principal
         If Banco_Real.Checked Then
             ' The returned connection string decides whether the live (S8_Real) or test (S8_Teste)
             ' database is updated. Every step below runs on that one connection.
-            Glob_Conexão = Funcoes_Banco_Dados_JaltaRio.Abre_ARQID("S8_Real", Application.StartupPath, Servidor, Caminho, 30)
+            Glob_Conexão = Funcoes_Banco_Dados_JaltaRio.Abre_ARQID("S8_Real", Application.StartupPath, Senha, Nome_Servidor, 30)
         Else
-            Glob_Conexão = Funcoes_Banco_Dados_JaltaRio.Abre_ARQID("S8_Teste", Application.StartupPath, Servidor, Caminho, 30)
+            Glob_Conexão = Funcoes_Banco_Dados_JaltaRio.Abre_ARQID("S8_Teste", Application.StartupPath, Senha, Nome_Servidor, 30)
         End If
 
         cn.ConnectionString = Glob_Conexão

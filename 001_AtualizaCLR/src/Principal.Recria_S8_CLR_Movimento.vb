@@ -10,8 +10,8 @@ Partial Public Class Principal
     Private Sub Recria_S8_CLR_Movimento()
         Dim SQLConnection1 As New SqlClient.SqlConnection
         Dim cm As New SqlClient.SqlCommand
-        Dim NomeServidor As String = ""
-        Dim NomeBanco As String = ""
+        Dim Senha As String = ""
+        Dim Nome_Servidor As String = ""
         Dim Versao As String
         Dim ComandoSQL As String
         Dim Commit As Boolean = False
@@ -19,9 +19,9 @@ Partial Public Class Principal
         ' The checkbox picks which of the two named configurations supplies the connection string.
         ' Everything below then runs against that database.
         If Banco_Real.Checked = True Then
-            Glob_Conexão = Abre_ARQID("S8_Real", System.Windows.Forms.Application.StartupPath, NomeServidor, NomeBanco, 30)
+            Glob_Conexão = Abre_ARQID("S8_Real", System.Windows.Forms.Application.StartupPath, Senha, Nome_Servidor, 30)
         Else
-            Glob_Conexão = Abre_ARQID("S8_Teste", System.Windows.Forms.Application.StartupPath, NomeServidor, NomeBanco, 30)
+            Glob_Conexão = Abre_ARQID("S8_Teste", System.Windows.Forms.Application.StartupPath, Senha, Nome_Servidor, 30)
         End If
 
         SQLConnection1.ConnectionString = Glob_Conexão

@@ -20,8 +20,8 @@ Partial Public Class Principal
         Dim Comando As String
         Dim Retorno_Produto As String
 
-        Dim Erro_Descricao As String = ""
-        Dim Erro_Status As String = ""
+        Dim Senha As String = ""
+        Dim Nome_Servidor As String = ""
 
 
         Mensagem.Text = ""
@@ -36,9 +36,9 @@ Partial Public Class Principal
 
         'Abrir a conexão com o Banco de dados
         If Banco_Real.Checked = True Then
-            Glob_Conexão = Funcoes_Banco_Dados_JaltaRio.Abre_ARQID("S8_Real", Application.StartupPath(), Erro_Descricao, Erro_Status, 30)
+            Glob_Conexão = Funcoes_Banco_Dados_JaltaRio.Abre_ARQID("S8_Real", Application.StartupPath(), Senha, Nome_Servidor, 30)
         Else
-            Glob_Conexão = Funcoes_Banco_Dados_JaltaRio.Abre_ARQID("S8_Teste", Application.StartupPath(), Erro_Descricao, Erro_Status, 30)
+            Glob_Conexão = Funcoes_Banco_Dados_JaltaRio.Abre_ARQID("S8_Teste", Application.StartupPath(), Senha, Nome_Servidor, 30)
         End If
         Try
             Sql_Conexão.ConnectionString = Glob_Conexão

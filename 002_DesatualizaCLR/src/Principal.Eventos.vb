@@ -21,14 +21,14 @@ Partial Public Class Principal
 
         Dim SQL_Conexão As New SqlClient.SqlConnection
         Dim SQL_Comando As New SqlClient.SqlCommand
-        Dim Senha_Login As String
-        Dim Nome_Login As String
+        Dim Senha As String
+        Dim Nome_Servidor As String
         Dim Resultado As Integer
         Dim Comando_SQL As String
         Dim Ok As Boolean = False
         Dim Resultado_S8 As String
-        Senha_Login = ""
-        Nome_Login = ""
+        Senha = ""
+        Nome_Servidor = ""
         Mensagem.Text = ""
 
         ' Disabled because DoEvents below keeps processing UI input, and a second click would
@@ -40,9 +40,9 @@ Partial Public Class Principal
         Glob_Erro = False
 
         If Me.Banco_Real.Checked = True Then
-            Glob_Conexão = Funcoes_Banco_Dados_JaltaRio.Abre_ARQID("S8_Real", Application.StartupPath, Senha_Login, Nome_Login, 30)
+            Glob_Conexão = Funcoes_Banco_Dados_JaltaRio.Abre_ARQID("S8_Real", Application.StartupPath, Senha, Nome_Servidor, 30)
         Else
-            Glob_Conexão = Funcoes_Banco_Dados_JaltaRio.Abre_ARQID("S8_Teste", Application.StartupPath, Senha_Login, Nome_Login, 30)
+            Glob_Conexão = Funcoes_Banco_Dados_JaltaRio.Abre_ARQID("S8_Teste", Application.StartupPath, Senha, Nome_Servidor, 30)
 
         End If
 

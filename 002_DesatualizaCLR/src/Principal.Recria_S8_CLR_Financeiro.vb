@@ -10,8 +10,8 @@ Partial Public Class Principal
 
         Dim objConexao As New SqlClient.SqlConnection
         Dim objCommand As New SqlClient.SqlCommand
-        Dim str_conex_central = ""
-        Dim strRegCliente = ""
+        Dim Senha = ""
+        Dim Nome_Servidor = ""
         Dim strVersao As String
         Dim strProcedure As String
         Dim blnErro As Boolean = False
@@ -20,9 +20,9 @@ Partial Public Class Principal
         ' Banco_Real picks the "S8_Real" entry and anything else picks "S8_Teste", so the same run
         ' can target either database.
         If Banco_Real.Checked Then
-            Glob_Conexão = Funcoes_Banco_Dados_JaltaRio.Abre_ARQID("S8_Real", Application.StartupPath, str_conex_central, strRegCliente, 30)
+            Glob_Conexão = Funcoes_Banco_Dados_JaltaRio.Abre_ARQID("S8_Real", Application.StartupPath, Senha, Nome_Servidor, 30)
         Else
-            Glob_Conexão = Funcoes_Banco_Dados_JaltaRio.Abre_ARQID("S8_Teste", Application.StartupPath, str_conex_central, strRegCliente, 30)
+            Glob_Conexão = Funcoes_Banco_Dados_JaltaRio.Abre_ARQID("S8_Teste", Application.StartupPath, Senha, Nome_Servidor, 30)
         End If
 
         objConexao.ConnectionString = Glob_Conexão

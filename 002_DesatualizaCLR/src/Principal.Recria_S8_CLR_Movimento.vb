@@ -11,8 +11,8 @@ Partial Public Class Principal
     ''' rolls back, shows its message in Mensagem and returns.
     ''' </summary>
     Private Sub Recria_S8_CLR_Movimento()
-        Dim Pam1 As String
-        Dim Pam2 As String
+        Dim Senha As String
+        Dim Nome_Servidor As String
         ' Every command below shares this connection, and the transaction is begun on it, so it
         ' must stay open until Commit or Rollback.
         Dim ComandoStr As New SqlConnection
@@ -22,17 +22,17 @@ Partial Public Class Principal
         Dim Versao As String
         Dim SQLStr As String
 
-        Pam1 = ""
-        Pam2 = ""
+        Senha = ""
+        Nome_Servidor = ""
 
         'ATUALIZA AS PROCEDURES NO BANCO DE DADOS CLIENTE
 
         If Me.Banco_Real.Checked = True Then
             ' Banco_Real checked selects the "S8_Real" entry, otherwise "S8_Teste"; the returned
             ' text is used directly as the connection string.
-            Glob_Conexão = Abre_ARQID("S8_Real", Application.StartupPath, Pam1, Pam2, 30)
+            Glob_Conexão = Abre_ARQID("S8_Real", Application.StartupPath, Senha, Nome_Servidor, 30)
         Else
-            Glob_Conexão = Abre_ARQID("S8_Teste", Application.StartupPath, Pam1, Pam2, 30)
+            Glob_Conexão = Abre_ARQID("S8_Teste", Application.StartupPath, Senha, Nome_Servidor, 30)
         End If
 
         'Conectando

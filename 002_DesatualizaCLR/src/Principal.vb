@@ -175,8 +175,8 @@ Partial Public Class Principal
         Dim rt As Integer
         Dim sql As String
         Dim cmd = New SqlCommand
-        Dim SERVIDOR As String = ""
-        Dim BANCO_DADOS As String = ""
+        Dim Senha As String = ""
+        Dim Nome_Servidor As String = ""
 
         Dim Servidor_Fisico_Logico As Boolean = False
 
@@ -193,9 +193,9 @@ Partial Public Class Principal
 
         ' The radio button picks which profile name is passed to Abre_ARQID.
         If Banco_Real.Checked Then
-            Glob_Conexão = Abre_ARQID("S8_Real", Application.StartupPath, SERVIDOR, BANCO_DADOS, 30)
+            Glob_Conexão = Abre_ARQID("S8_Real", Application.StartupPath, Senha, Nome_Servidor, 30)
         Else
-            Glob_Conexão = Abre_ARQID("S8_Teste", Application.StartupPath, SERVIDOR, BANCO_DADOS, 30)
+            Glob_Conexão = Abre_ARQID("S8_Teste", Application.StartupPath, Senha, Nome_Servidor, 30)
         End If
 
         Try
