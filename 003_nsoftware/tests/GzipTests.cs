@@ -12,26 +12,26 @@ using Xunit;
 
 namespace nsoftware.Tests {
   /// <summary>
-  /// Receives the events of ipz72c32aa, as Gzip does.
+  /// Receives the events of GzipEngine, as Gzip does.
   /// </summary>
-  class Sink : ipz72c32r {
+  class Sink : IGzipEvents {
     public List<string> Events = new List<string>();
     public MemoryStream Data = new MemoryStream();
     public bool Overwrite = true;
     public bool Ignore = false;
-    public void a(byte[] data, JString name, long position, int percent) {
+    public void FireProgress(byte[] data, JString name, long position, int percent) {
       if (data != null) Data.Write(data, 0, data.Length);
     }
-    public void a(JString[] names, bool[] overwrite) {
+    public void FireOverwrite(JString[] names, bool[] overwrite) {
       Events.Add("overwrite " + Path.GetFileName(JString.Unwrap(names[0])));
       overwrite[0] = Overwrite;
     }
-    public void a(JString description, int code, int index, JString file, bool[] ignore) {
+    public void FireError(JString description, int code, int index, JString file, bool[] ignore) {
       Events.Add("error " + code);
       ignore[0] = Ignore;
     }
-    public void a(int index) { Events.Add("begin " + index); }
-    public void b(int index) { Events.Add("end " + index); }
+    public void FireBeginFile(int index) { Events.Add("begin " + index); }
+    public void FireEndFile(int index) { Events.Add("end " + index); }
   }
 
   public class GzipTests : IDisposable {
@@ -62,22 +62,22 @@ namespace nsoftware.Tests {
     }
 
     // Set up as the Gzip constructor does.
-    internal ipz72c32aa New() {
-      ipz72c32aa gz = new ipz72c32aa(sink, sink);
-      gz.o(JString.Wrap(""));
-      ((ipz72c32g) gz).b(4);
-      ((ipz72c32g) gz).a(false);
-      gz.a(JString.Wrap(""));
-      gz.b(JString.Wrap(""));
-      gz.c(JString.Wrap(""));
+    internal GzipEngine New() {
+      GzipEngine gz = new GzipEngine(sink, sink);
+      gz.SetArchiveFile(JString.Wrap(""));
+      gz.SetCompressionLevel(4);
+      gz.SetEnableStreaming(false);
+      gz.SetExtractToPath(JString.Wrap(""));
+      gz.SetFileCompressedName(JString.Wrap(""));
+      gz.SetFileDecompressedName(JString.Wrap(""));
       return gz;
     }
 
     internal string Compress(string source, string archive) {
-      ipz72c32aa gz = New();
-      gz.o(JString.Wrap(archive));
-      gz.c(JString.Wrap(source));
-      gz.l();
+      GzipEngine gz = New();
+      gz.SetArchiveFile(JString.Wrap(archive));
+      gz.SetFileDecompressedName(JString.Wrap(source));
+      gz.Compress();
       return archive;
     }
 
@@ -110,37 +110,37 @@ namespace nsoftware.Tests {
     [Fact]
     public void ScanReadsNameAndDate() {
       Compress(Source("src.txt", 1), P("x.gz"));
-      ipz72c32aa gz = New();
-      gz.o(JString.Wrap(P("x.gz")));
-      gz.f();
-      Assert.Equal("src.txt", JString.Unwrap(gz.i()));
-      Assert.Equal(Date, new DateTime(gz.e()).ToUniversalTime());
-      Assert.True(gz.g());
+      GzipEngine gz = New();
+      gz.SetArchiveFile(JString.Wrap(P("x.gz")));
+      gz.Scan();
+      Assert.Equal("src.txt", JString.Unwrap(gz.GetFileCompressedName()));
+      Assert.Equal(Date, new DateTime(gz.GetFileCompressedDate()).ToUniversalTime());
+      Assert.True(gz.HasMoreData());
     }
 
     [Fact]
     public void ExtractTakesOneMemberAtATime() {
-      ipz72c32aa gz = New();
-      gz.o(JString.Wrap(TwoMembers()));
-      gz.a(JString.Wrap(P("out")));
-      gz.h();
+      GzipEngine gz = New();
+      gz.SetArchiveFile(JString.Wrap(TwoMembers()));
+      gz.SetExtractToPath(JString.Wrap(P("out")));
+      gz.Extract();
       Assert.Equal(Content(1), File.ReadAllBytes(P("out/a.txt")));
       Assert.False(File.Exists(P("out/b.txt")));
-      Assert.True(gz.g());
-      gz.h();
+      Assert.True(gz.HasMoreData());
+      gz.Extract();
       Assert.Equal(Content(3), File.ReadAllBytes(P("out/b.txt")));
       Assert.Equal(Date, File.GetLastWriteTimeUtc(P("out/b.txt")));
-      Assert.False(gz.g());
-      Assert.Throws<ipz72c32m>(() => gz.h());
+      Assert.False(gz.HasMoreData());
+      Assert.Throws<OperationException>(() => gz.Extract());
       Assert.Equal(Content(3), File.ReadAllBytes(P("out/b.txt")));
     }
 
     [Fact]
     public void ExtractAllWritesEveryMember() {
-      ipz72c32aa gz = New();
-      gz.o(JString.Wrap(TwoMembers()));
-      gz.a(JString.Wrap(P("out")));
-      gz.m();
+      GzipEngine gz = New();
+      gz.SetArchiveFile(JString.Wrap(TwoMembers()));
+      gz.SetExtractToPath(JString.Wrap(P("out")));
+      gz.ExtractAll();
       Assert.Equal(Content(1), File.ReadAllBytes(P("out/a.txt")));
       Assert.Equal(Content(3), File.ReadAllBytes(P("out/b.txt")));
       Assert.Equal(new[] {"begin 0", "end 0", "begin 1", "end 1"}, sink.Events);
@@ -148,22 +148,22 @@ namespace nsoftware.Tests {
 
     [Fact]
     public void StreamingPassesCompressedDataToProgress() {
-      ipz72c32aa gz = New();
-      gz.a(true);
-      gz.c(JString.Wrap(Source("src.txt", 5)));
-      gz.l();
+      GzipEngine gz = New();
+      gz.SetEnableStreaming(true);
+      gz.SetFileDecompressedName(JString.Wrap(Source("src.txt", 5)));
+      gz.Compress();
       Assert.Equal(Content(5), Gunzip(sink.Data.ToArray()));
     }
 
     [Fact]
     public void ConfigSetsAndReads() {
-      ipz72c32aa gz = New();
-      Assert.Equal("", JString.Unwrap(gz.m(JString.Wrap("Encoding=utf-8"))));
-      Assert.Equal("utf-8", JString.Unwrap(gz.m(JString.Wrap("encoding"))));
-      Assert.Equal("False", JString.Unwrap(gz.m(JString.Wrap("OverwriteReadonlyFiles"))));
-      gz.m(JString.Wrap("overwritereadonlyfiles=true"));
-      Assert.Equal("True", JString.Unwrap(gz.m(JString.Wrap("overwritereadonlyfiles"))));
-      Assert.Throws<ipz72c32m>(() => gz.m(JString.Wrap("nosuchsetting")));
+      GzipEngine gz = New();
+      Assert.Equal("", JString.Unwrap(gz.Config(JString.Wrap("Encoding=utf-8"))));
+      Assert.Equal("utf-8", JString.Unwrap(gz.Config(JString.Wrap("encoding"))));
+      Assert.Equal("False", JString.Unwrap(gz.Config(JString.Wrap("OverwriteReadonlyFiles"))));
+      gz.Config(JString.Wrap("overwritereadonlyfiles=true"));
+      Assert.Equal("True", JString.Unwrap(gz.Config(JString.Wrap("overwritereadonlyfiles"))));
+      Assert.Throws<OperationException>(() => gz.Config(JString.Wrap("nosuchsetting")));
     }
 
     [Fact]
@@ -171,10 +171,10 @@ namespace nsoftware.Tests {
       byte[] archive = File.ReadAllBytes(Compress(Source("src.txt", 1), P("x.gz")));
       archive[archive.Length - 8] ^= 0xff;
       File.WriteAllBytes(P("x.gz"), archive);
-      ipz72c32aa gz = New();
-      gz.o(JString.Wrap(P("x.gz")));
-      gz.a(JString.Wrap(P("out")));
-      ipz72c32m error = Assert.Throws<ipz72c32m>(() => gz.h());
+      GzipEngine gz = New();
+      gz.SetArchiveFile(JString.Wrap(P("x.gz")));
+      gz.SetExtractToPath(JString.Wrap(P("out")));
+      OperationException error = Assert.Throws<OperationException>(() => gz.Extract());
       Assert.Contains("CRC", error.Message);
     }
 
@@ -186,15 +186,15 @@ namespace nsoftware.Tests {
       Directory.CreateDirectory(P("out"));
       File.WriteAllText(P("out/src.txt"), "old");
       File.SetAttributes(P("out/src.txt"), FileAttributes.ReadOnly);
-      ipz72c32aa gz = New();
-      gz.m(JString.Wrap("overwritereadonlyfiles=" + allow));
-      gz.o(JString.Wrap(archive));
-      gz.a(JString.Wrap(P("out")));
+      GzipEngine gz = New();
+      gz.Config(JString.Wrap("overwritereadonlyfiles=" + allow));
+      gz.SetArchiveFile(JString.Wrap(archive));
+      gz.SetExtractToPath(JString.Wrap(P("out")));
       if (allow) {
-        gz.h();
+        gz.Extract();
         Assert.Equal(Content(1), File.ReadAllBytes(P("out/src.txt")));
       } else {
-        Assert.Equal(112, Assert.Throws<ipz72c32m>(() => gz.h()).ab);
+        Assert.Equal(112, Assert.Throws<OperationException>(() => gz.Extract()).errorCode);
         Assert.Contains("error 112", sink.Events);
         Assert.Equal("old", File.ReadAllText(P("out/src.txt")));
       }
@@ -206,10 +206,10 @@ namespace nsoftware.Tests {
       Directory.CreateDirectory(P("out"));
       File.WriteAllText(P("out/src.txt"), "old");
       sink.Overwrite = false;
-      ipz72c32aa gz = New();
-      gz.o(JString.Wrap(archive));
-      gz.a(JString.Wrap(P("out")));
-      gz.h();
+      GzipEngine gz = New();
+      gz.SetArchiveFile(JString.Wrap(archive));
+      gz.SetExtractToPath(JString.Wrap(P("out")));
+      gz.Extract();
       Assert.Equal("old", File.ReadAllText(P("out/src.txt")));
       Assert.Contains("overwrite src.txt", sink.Events);
     }
@@ -217,18 +217,18 @@ namespace nsoftware.Tests {
     [Fact]
     public void CompressOntoItselfIsRefused() {
       string source = Source("src.txt", 1);
-      ipz72c32aa gz = New();
-      gz.o(JString.Wrap(source));
-      gz.c(JString.Wrap(source));
-      Assert.Equal(112, Assert.Throws<ipz72c32m>(() => gz.l()).ab);
+      GzipEngine gz = New();
+      gz.SetArchiveFile(JString.Wrap(source));
+      gz.SetFileDecompressedName(JString.Wrap(source));
+      Assert.Equal(112, Assert.Throws<OperationException>(() => gz.Compress()).errorCode);
       Assert.Equal(Content(1), File.ReadAllBytes(source));
     }
 
     [Fact]
     public void CompressWithoutArchiveOrStreamingIsRefused() {
-      ipz72c32aa gz = New();
-      gz.c(JString.Wrap(Source("src.txt", 1)));
-      Assert.Equal(119, Assert.Throws<ipz72c32m>(() => gz.l()).ab);
+      GzipEngine gz = New();
+      gz.SetFileDecompressedName(JString.Wrap(Source("src.txt", 1)));
+      Assert.Equal(119, Assert.Throws<OperationException>(() => gz.Compress()).errorCode);
     }
 
     [Fact]

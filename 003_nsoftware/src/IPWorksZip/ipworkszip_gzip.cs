@@ -16,7 +16,7 @@ namespace nsoftware.IPWorksZip {
   [System.Serializable()]
   public class IPWorksZipException : System.SystemException {
     /// <summary>
-    /// -1 stays as the code whenever the exception is not built from an ipz72c32ai.
+    /// -1 stays as the code whenever the exception is not built from an ComponentException.
     /// </summary>
     private int code = -1;
 
@@ -36,19 +36,19 @@ namespace nsoftware.IPWorksZip {
     public IPWorksZipException() { }
     public IPWorksZipException(string msg) : base(msg) { }
     /// <summary>
-    /// When e is an ipz72c32ai, its inner exception becomes the cause and its ab value becomes
+    /// When e is a ComponentException, its inner exception becomes the cause and its errorCode becomes
     /// Code, so callers see the underlying fault rather than the internal wrapper.
     /// </summary>
-    public IPWorksZipException(string msg, Exception e) : base(msg, e is ipz72c32ai ? e.InnerException : e) {
-      if (e is ipz72c32ai)
-        code = ((ipz72c32ai) e).ab;
+    public IPWorksZipException(string msg, Exception e) : base(msg, e is ComponentException ? e.InnerException : e) {
+      if (e is ComponentException)
+        code = ((ComponentException) e).errorCode;
     }
 
     /// <summary>
-    /// Message and cause both come from the internal exception, and Code takes its ab value.
+    /// Message and cause both come from the internal exception, and Code takes its errorCode.
     /// </summary>
-    internal IPWorksZipException(ipz72c32ai e) : base(JString.Unwrap(e.a()), e.b()) {
-      code = e.ab;
+    internal IPWorksZipException(ComponentException e) : base(JString.Unwrap(e.GetMessage()), e.GetCause()) {
+      code = e.errorCode;
     }
 
     public int Code { get {
@@ -75,10 +75,10 @@ namespace nsoftware.IPWorksZip {
     }
 
     /// <summary>
-    /// Used by every property and method of Gzip to turn an internal ipz72c32ai into the public
+    /// Used by every property and method of Gzip to turn an internal ComponentException into the public
     /// exception type.
     /// </summary>
-    internal IPWorksZipGzipException(ipz72c32ai e) : base (e) { }
+    internal IPWorksZipGzipException(ComponentException e) : base (e) { }
   }
 
   public class GzipBeginFileEventArgs : EventArgs {
@@ -202,9 +202,9 @@ public GzipProgressEventArgs(){}
   /// </summary>
   [LicenseProvider(typeof(GzipExtraValues))]
   public class Gzip :
-    System.ComponentModel.Component, ipz72c32r
+    System.ComponentModel.Component, IGzipEvents
   {
-    internal ipz72c32aa obj;
+    internal GzipEngine obj;
 
     #region Object Lifecycle
 
@@ -274,16 +274,16 @@ private static bool FromLocalHost(){
       // Sets the initial ArchiveFile, CompressionLevel 4, EnableStreaming false and the three name
       // properties, matching the DefaultValue attributes on those properties.
       try {
-        obj = new ipz72c32aa(this, this);
-        obj.o(JString.Wrap(""));
-        ((ipz72c32g) obj).b(4);
-        ((ipz72c32g) obj).a(false);
-        obj.a(JString.Wrap(""));
-        obj.b(JString.Wrap(""));
-        obj.c(JString.Wrap(""));
+        obj = new GzipEngine(this, this);
+        obj.SetArchiveFile(JString.Wrap(""));
+        obj.SetCompressionLevel(4);
+        obj.SetEnableStreaming(false);
+        obj.SetExtractToPath(JString.Wrap(""));
+        obj.SetFileCompressedName(JString.Wrap(""));
+        obj.SetFileDecompressedName(JString.Wrap(""));
 
       }
-      catch (ipz72c32ai) {}
+      catch (ComponentException) {}
       // A supplied initstr is checked by ipz72c32h.a and the LicenseManager path is skipped.
       if (ins != null) {
         ipz72c32h.a(32, typeof(Gzip), ins);
@@ -450,7 +450,7 @@ private static bool FromLocalHost(){
     /// <summary>
     /// Sink for OnBeginFile; does nothing when no handler is attached.
     /// </summary>
-    void ipz72c32ab.a(int index) {
+    void IArchiveEvents.FireBeginFile(int index) {
       if (beginFileHandler != null) {
         GzipBeginFileEventArgs ee = new GzipBeginFileEventArgs();
       ee._Index = index;
@@ -469,17 +469,17 @@ private static bool FromLocalHost(){
             beginFileHandler(this, ee);
           }
         } catch(Exception ee_){
-        ipz72c32ai wrapped = new ipz72c32ai(ee_);
-          // A handler exception is rethrown, wrapped, unless obj.z() returns true, in which case
-          // it is dropped and processing continues.
-          if (!obj.z()) {
+        ComponentException wrapped = new ComponentException(ee_);
+          // A handler exception is rethrown, wrapped, unless obj.DropsHandlerErrors() returns true, in
+          // which case it is dropped and processing continues.
+          if (!obj.DropsHandlerErrors()) {
           throw wrapped;
         }
       }
     }
     }
 
-    void ipz72c32ab.b(int index) {
+    void IArchiveEvents.FireEndFile(int index) {
       if (endFileHandler != null) {
         GzipEndFileEventArgs ee = new GzipEndFileEventArgs();
       ee._Index = index;
@@ -494,8 +494,8 @@ private static bool FromLocalHost(){
             endFileHandler(this, ee);
           }
         } catch(Exception ee_){
-        ipz72c32ai wrapped = new ipz72c32ai(ee_);
-          if (!obj.z()) {
+        ComponentException wrapped = new ComponentException(ee_);
+          if (!obj.DropsHandlerErrors()) {
           throw wrapped;
         }
       }
@@ -506,7 +506,7 @@ private static bool FromLocalHost(){
     /// ignore is a one-element array used as an in-out argument; index 0 carries the handler's
     /// choice back to the caller.
     /// </summary>
-    void ipz72c32ab.a(JString description, int errorCode, int index, JString filename, bool[] ignore) {
+    void IArchiveEvents.FireError(JString description, int errorCode, int index, JString filename, bool[] ignore) {
       if (errorHandler != null) {
         GzipErrorEventArgs ee = new GzipErrorEventArgs();
       ee._Description = JString.Unwrap(description);
@@ -525,8 +525,8 @@ private static bool FromLocalHost(){
             errorHandler(this, ee);
           }
         } catch(Exception ee_){
-        ipz72c32ai wrapped = new ipz72c32ai(ee_);
-          if (!obj.z()) {
+        ComponentException wrapped = new ComponentException(ee_);
+          if (!obj.DropsHandlerErrors()) {
           throw wrapped;
         }
       }
@@ -539,7 +539,7 @@ private static bool FromLocalHost(){
     /// filename and overwrite are one-element in-out arrays; a handler may rename the target file
     /// as well as decide on overwrite.
     /// </summary>
-    void ipz72c32ab.a(JString[] filename, bool[] overwrite) {
+    void IArchiveEvents.FireOverwrite(JString[] filename, bool[] overwrite) {
       if (overwriteHandler != null) {
         GzipOverwriteEventArgs ee = new GzipOverwriteEventArgs();
       ee._Filename = JString.Unwrap(filename[0]);
@@ -555,8 +555,8 @@ private static bool FromLocalHost(){
             overwriteHandler(this, ee);
           }
         } catch(Exception ee_){
-        ipz72c32ai wrapped = new ipz72c32ai(ee_);
-          if (!obj.z()) {
+        ComponentException wrapped = new ComponentException(ee_);
+          if (!obj.DropsHandlerErrors()) {
           throw wrapped;
         }
       }
@@ -570,7 +570,7 @@ private static bool FromLocalHost(){
     /// data reaches the handler without a copy; a handler that keeps it sees later changes by the
     /// caller.
     /// </summary>
-    void ipz72c32ab.a(byte[] data, JString filename, long bytesProcessed, int percentProcessed) {
+    void IArchiveEvents.FireProgress(byte[] data, JString filename, long bytesProcessed, int percentProcessed) {
       if (progressHandler != null) {
         GzipProgressEventArgs ee = new GzipProgressEventArgs();
       ee._DataB = data;
@@ -588,8 +588,8 @@ private static bool FromLocalHost(){
             progressHandler(this, ee);
           }
         } catch(Exception ee_){
-        ipz72c32ai wrapped = new ipz72c32ai(ee_);
-          if (!obj.z()) {
+        ComponentException wrapped = new ComponentException(ee_);
+          if (!obj.DropsHandlerErrors()) {
           throw wrapped;
         }
       }
@@ -605,14 +605,14 @@ private static bool FromLocalHost(){
     public string ArchiveFile {
       get {
         // Properties forward to obj; a null string is passed through as a null JString.
-        string ret = JString.Unwrap(obj.q());
+        string ret = JString.Unwrap(obj.GetArchiveFile());
         return ret;
       }
       set {
         try {
-        obj.o(JString.Wrap(value));
+        obj.SetArchiveFile(JString.Wrap(value));
         }
-        catch (ipz72c32ai ex) {
+        catch (ComponentException ex) {
           throw new IPWorksZipGzipException(ex);
         }
       }
@@ -624,14 +624,14 @@ private static bool FromLocalHost(){
     [DefaultValue(4)]
     public int CompressionLevel {
       get {
-        int ret = obj.p();
+        int ret = obj.GetCompressionLevel();
         return ret;
       }
       set {
         try {
-        ((ipz72c32g) obj).b(value);
+        obj.SetCompressionLevel(value);
         }
-        catch (ipz72c32ai ex) {
+        catch (ComponentException ex) {
           throw new IPWorksZipGzipException(ex);
         }
       }
@@ -640,14 +640,14 @@ private static bool FromLocalHost(){
     [DefaultValue(false)]
     public bool EnableStreaming {
       get {
-        bool ret = obj.n();
+        bool ret = obj.GetEnableStreaming();
         return ret;
       }
       set {
         try {
-        ((ipz72c32g) obj).a(value);
+        obj.SetEnableStreaming(value);
         }
-        catch (ipz72c32ai ex) {
+        catch (ComponentException ex) {
           throw new IPWorksZipGzipException(ex);
         }
       }
@@ -656,14 +656,14 @@ private static bool FromLocalHost(){
     [DefaultValue("")]
     public string ExtractToPath {
       get {
-        string ret = JString.Unwrap(obj.k());
+        string ret = JString.Unwrap(obj.GetExtractToPath());
         return ret;
       }
       set {
         try {
-        obj.a(JString.Wrap(value));
+        obj.SetExtractToPath(JString.Wrap(value));
         }
-        catch (ipz72c32ai ex) {
+        catch (ComponentException ex) {
           throw new IPWorksZipGzipException(ex);
         }
       }
@@ -675,7 +675,7 @@ private static bool FromLocalHost(){
     [DefaultValue(0)]
     public long FileCompressedDate {
       get {
-        long ret = obj.e();
+        long ret = obj.GetFileCompressedDate();
         return ret;
       }
     }
@@ -683,14 +683,14 @@ private static bool FromLocalHost(){
     [DefaultValue("")]
     public string FileCompressedName {
       get {
-        string ret = JString.Unwrap(obj.i());
+        string ret = JString.Unwrap(obj.GetFileCompressedName());
         return ret;
       }
       set {
         try {
-        obj.b(JString.Wrap(value));
+        obj.SetFileCompressedName(JString.Wrap(value));
         }
-        catch (ipz72c32ai ex) {
+        catch (ComponentException ex) {
           throw new IPWorksZipGzipException(ex);
         }
       }
@@ -699,14 +699,14 @@ private static bool FromLocalHost(){
     [DefaultValue("")]
     public string FileDecompressedName {
       get {
-        string ret = JString.Unwrap(obj.j());
+        string ret = JString.Unwrap(obj.GetFileDecompressedName());
         return ret;
       }
       set {
         try {
-        obj.c(JString.Wrap(value));
+        obj.SetFileDecompressedName(JString.Wrap(value));
         }
-        catch (ipz72c32ai ex) {
+        catch (ComponentException ex) {
           throw new IPWorksZipGzipException(ex);
         }
       }
@@ -715,7 +715,7 @@ private static bool FromLocalHost(){
     [DefaultValue(false)]
     public bool HasMoreData {
       get {
-        bool ret = obj.g();
+        bool ret = obj.HasMoreData();
         return ret;
       }
     }
@@ -729,49 +729,49 @@ private static bool FromLocalHost(){
     /// </summary>
     public string Config(string configurationString) {
       try {
-        return JString.Unwrap(obj.m(JString.Wrap(configurationString)));
+        return JString.Unwrap(obj.Config(JString.Wrap(configurationString)));
       }
-      catch (ipz72c32ai ex) {
+      catch (ComponentException ex) {
         throw new IPWorksZipGzipException(ex);
       }
     }
     public void Abort() {
       try {
-      obj.r();
+      obj.Abort();
       }
-      catch (ipz72c32ai ex) {
+      catch (ComponentException ex) {
         throw new IPWorksZipGzipException(ex);
       }
     }
     public void Compress() {
       try {
-      obj.l();
+      obj.Compress();
       }
-      catch (ipz72c32ai ex) {
+      catch (ComponentException ex) {
         throw new IPWorksZipGzipException(ex);
       }
     }
     public void Extract() {
       try {
-      obj.h();
+      obj.Extract();
       }
-      catch (ipz72c32ai ex) {
+      catch (ComponentException ex) {
         throw new IPWorksZipGzipException(ex);
       }
     }
     public void ExtractAll() {
       try {
-      obj.m();
+      obj.ExtractAll();
       }
-      catch (ipz72c32ai ex) {
+      catch (ComponentException ex) {
         throw new IPWorksZipGzipException(ex);
       }
     }
     public void Scan() {
       try {
-      obj.f();
+      obj.Scan();
       }
-      catch (ipz72c32ai ex) {
+      catch (ComponentException ex) {
         throw new IPWorksZipGzipException(ex);
       }
     }

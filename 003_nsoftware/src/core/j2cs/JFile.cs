@@ -2,7 +2,6 @@ namespace nsoftware.core.j2cs {
   using System;
   using System.IO;
   using nsoftware.core;
-  using nsoftware.core;
 
   internal class JFile {
     private FileInfo info;

@@ -3,7 +3,6 @@ namespace nsoftware.core.j2cs {
   using System.Text;
   using System.Collections;
   using nsoftware.core;
-  using nsoftware.core;
 
   /// <summary>
   /// ToString prints items as "[a, b]", like a Java list; a null item throws.

@@ -1,7 +1,6 @@
 namespace nsoftware.core.j2cs {
   using System.IO;
   using nsoftware.core;
-  using nsoftware.core;
 
   /// <summary>
   /// Java-style stream adapter; Read returns -1 at end of stream instead of 0.

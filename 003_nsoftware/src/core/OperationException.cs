@@ -6,14 +6,14 @@ namespace nsoftware.core {
     /// <summary>
     /// Error of a component operation: a code with its description, or a failed I/O operation.
     /// </summary>
-    internal class ipz72c32m : ipz72c32ai {
+    internal class OperationException : ComponentException {
 
     /// <exclude/>
-    public ipz72c32m(int code, JString description) : base(code, description, null) {
+    public OperationException(int code, JString description) : base(code, description, null) {
     }
 
     /// <exclude/>
-    public ipz72c32m(IOException ex) : base(-1, ipz72c32ai.a(ex), ex) {
+    public OperationException(IOException ex) : base(-1, ComponentException.GetMessage(ex), ex) {
     }
     }
 

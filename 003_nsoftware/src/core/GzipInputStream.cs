@@ -4,11 +4,11 @@ using nsoftware.core.j2cs;
 
 namespace nsoftware.core {
     /// <summary>
-    /// Gzip reader, one member after another: i() reads a header, reads return the inflated data,
-    /// h() checks the trailer, g() gets ready for the next member. Input read past the end of the
-    /// deflate data goes back to the PushbackStream.
+    /// Gzip reader, one member after another: ReadHeader() reads a header, reads return the inflated
+    /// data, ReadTrailer() checks the trailer, PrepareNextMember() gets ready for the next member.
+    /// Input read past the end of the deflate data goes back to the PushbackStream.
     /// </summary>
-    internal unsafe class ipz72c32t : JStream {
+    internal unsafe class GzipInputStream : JStream {
 
     PushbackStream input;
 
@@ -16,7 +16,7 @@ namespace nsoftware.core {
 
     int bufferOffset = 0, bufferLength = 0;
 
-    ipz72c32f.z_stream* strm = null;
+    Zlib.z_stream* strm = null;
 
     /// <summary>
     /// 0 before a header, 1 inflating, 2 after the deflate data, 3 after the trailer.
@@ -34,7 +34,7 @@ namespace nsoftware.core {
     long position = 0;
 
     /// <exclude/>
-    public ipz72c32t(JStream source) : base(JStream.GetStream(source)) {
+    public GzipInputStream(JStream source) : base(JStream.GetStream(source)) {
       input = new PushbackStream(source, buffer.Length);
     }
 
@@ -65,7 +65,7 @@ namespace nsoftware.core {
     /// <summary>
     /// Whether a member follows (or the current one is not done).
     /// </summary>
-    public bool b() {
+    public bool HasNextMember() {
       if (state == 1 || state == 2) {
         return true;
       }
@@ -76,7 +76,7 @@ namespace nsoftware.core {
     /// <summary>
     /// Reads the header of the next member.
     /// </summary>
-    public void i() {
+    public void ReadHeader() {
       if (Next() != 0x1f || Next() != 0x8b || Next() != 8) {
         throw new IOException("Not in GZIP format.");
       }
@@ -101,14 +101,14 @@ namespace nsoftware.core {
       date = seconds * 1000;
       crc = 0;
       size = 0;
-      strm = ipz72c32f.b();
+      strm = Zlib.CreateInflateStream();
       state = 1;
     }
 
     /// <summary>
     /// Date of the member, in milliseconds since 1970.
     /// </summary>
-    public long c() {
+    public long GetFileDate() {
       if (state == 0) {
         throw new EndOfStreamException("No more entries in the archive.");
       }
@@ -119,7 +119,7 @@ namespace nsoftware.core {
     /// <summary>
     /// File name of the member.
     /// </summary>
-    public JString d() {
+    public JString GetFileName() {
       JString result = name;
       return result;
     }
@@ -127,7 +127,7 @@ namespace nsoftware.core {
     /// <summary>
     /// Count of archive bytes read so far.
     /// </summary>
-    public long m() {
+    public long GetPosition() {
       long result = position;
       return result;
     }
@@ -151,23 +151,23 @@ namespace nsoftware.core {
           strm->avail_in = (uint) bufferLength;
           strm->next_out = target + offset;
           strm->avail_out = (uint) length;
-          status = ipz72c32f.inflate(strm, 0);
+          status = Zlib.inflate(strm, 0);
           position += bufferLength - (int) strm->avail_in;
           bufferOffset += bufferLength - (int) strm->avail_in;
           bufferLength = (int) strm->avail_in;
           count = length - (int) strm->avail_out;
         }
-        crc = ipz72c32f.a(crc, data, offset, count);
+        crc = Zlib.UpdateCrc(crc, data, offset, count);
         size += count;
         if (status == 1) {
-          ipz72c32f.a(strm);
+          Zlib.FreeInflateStream(strm);
           strm = null;
           input.Unread(buffer, bufferOffset, bufferLength);
           bufferLength = 0;
           state = 2;
         }
         else if (status != 0 && status != -5) {
-          throw new IOException(ipz72c32f.c(strm));
+          throw new IOException(Zlib.ErrorMessage(strm));
         }
         if (count > 0) {
           return count;
@@ -179,7 +179,7 @@ namespace nsoftware.core {
     /// <summary>
     /// Reads what is left of the member's data and checks its trailer.
     /// </summary>
-    public void h() {
+    public void ReadTrailer() {
       byte[] rest = new byte[buffer.Length];
       while (state == 1) {
         Read(rest, 0, rest.Length);
@@ -189,7 +189,7 @@ namespace nsoftware.core {
         uint storedSize = NextInt();
         state = 3;
         if (storedCrc != crc || storedSize != (uint) size) {
-          throw new ipz72c32p(JString.Wrap("The CRC checksum is incorrect."));
+          throw new ChecksumException(JString.Wrap("The CRC checksum is incorrect."));
         }
       }
     }
@@ -197,14 +197,14 @@ namespace nsoftware.core {
     /// <summary>
     /// Gets ready for the header of the next member.
     /// </summary>
-    public void g() {
+    public void PrepareNextMember() {
       state = 0;
     }
 
     /// <exclude/>
     public override void Close() {
       if (strm != null) {
-        ipz72c32f.a(strm);
+        Zlib.FreeInflateStream(strm);
         strm = null;
       }
       base.Close();

@@ -7,13 +7,13 @@ namespace nsoftware.core {
     /// Gzip writer: header with the file name and date, deflate data, CRC-32 and size trailer.
     /// The output goes to the archive file, or to the streaming sink when there is none.
     /// </summary>
-    internal class ipz72c32y : ipz72c32ak, ipz72c32as {
+    internal class GzipOutputStream : DeflaterOutputStream, IDeflaterOutput {
 
     JStream output;
 
     JString encoding;
 
-    ipz72c32ar sink;
+    IDataSink sink;
 
     JString name = JString.Wrap("");
 
@@ -24,37 +24,37 @@ namespace nsoftware.core {
     long size = 0;
 
     /// <exclude/>
-    public ipz72c32y(JStream output, JString encoding, ipz72c32ar sink) {
+    public GzipOutputStream(JStream output, JString encoding, IDataSink sink) {
       this.output = output;
       this.encoding = encoding;
       this.sink = sink;
-      cb = this;
-      ca = new ipz72c32l(this);
+      compressedOutput = this;
+      deflater = new Deflater(this);
     }
 
     /// <summary>
     /// File name stored in the header.
     /// </summary>
-    public void a(JString value) {
+    public void SetFileName(JString value) {
       name = value;
     }
 
     /// <summary>
     /// File date stored in the header, in milliseconds since 1970.
     /// </summary>
-    public void a(long value) {
+    public void SetFileDate(long value) {
       date = value;
     }
 
     /// <exclude/>
     public override void Write(byte[] data, int offset, int length) {
       base.Write(data, offset, length);
-      crc = ipz72c32f.a(crc, data, offset, length);
+      crc = Zlib.UpdateCrc(crc, data, offset, length);
       size += length;
     }
 
     /// <exclude/>
-    protected internal override void l() {
+    protected internal override void WriteHeader() {
       byte[] text = JString.Unwrap(encoding) == "" ? ipz72c32e.b(name) : Encoding.GetEncoding(JString.Unwrap(encoding)).GetBytes(JString.Unwrap(name));
       long seconds = date / 1000;
       byte[] header = new byte[] {0x1f, 0x8b, 8, (byte) (text.Length > 0 ? 8 : 0), (byte) seconds, (byte) (seconds >> 8), (byte) (seconds >> 16), (byte) (seconds >> 24), 0, 0};
@@ -66,9 +66,9 @@ namespace nsoftware.core {
     }
 
     /// <exclude/>
-    protected internal override void m() {
-      base.a((int) crc);
-      base.a((int) size);
+    protected internal override void WriteTrailer() {
+      base.WriteInt((int) crc);
+      base.WriteInt((int) size);
     }
 
     void Put(byte[] data, int count) {
@@ -76,11 +76,11 @@ namespace nsoftware.core {
         output.Write(data, 0, count);
       }
       else {
-        sink.n(data, 0, count);
+        sink.Write(data, 0, count);
       }
     }
 
-    void ipz72c32as.a(byte[] buffer, int offset, int count) {
+    void IDeflaterOutput.WriteOutput(byte[] buffer, int offset, int count) {
       if (offset != 0) {
         byte[] part = new byte[count];
         System.Array.Copy(buffer, offset, part, 0, count);
@@ -89,17 +89,17 @@ namespace nsoftware.core {
       Put(buffer, count);
     }
 
-    void ipz72c32as.b(int value) {
+    void IDeflaterOutput.WriteOutputByte(int value) {
       Put(new byte[] {(byte) value}, 1);
     }
 
-    void ipz72c32as.c() {
+    void IDeflaterOutput.FlushOutput() {
       if (output != null) {
         output.Flush();
       }
     }
 
-    void ipz72c32as.d() {
+    void IDeflaterOutput.CloseOutput() {
       if (output != null) {
         output.Close();
       }

@@ -6,10 +6,10 @@ namespace nsoftware.core {
     /// <summary>
     /// The deflater could not complete a request.
     /// </summary>
-    internal class ipz72c32af : IOException {
+    internal class DeflaterException : IOException {
 
     /// <exclude/>
-    public ipz72c32af(JString message) : base(JString.Unwrap(message)) {
+    public DeflaterException(JString message) : base(JString.Unwrap(message)) {
     }
     }
 

@@ -5,9 +5,9 @@ using System.Runtime.InteropServices;
 namespace nsoftware.core {
     /// <summary>
     /// Deflater over the machine's zlib (libz.so.1), writing raw deflate data without a zlib header.
-    /// Input given to a() must stay unchanged until c() says it is used up.
+    /// Input given to SetInput() must stay unchanged until NeedsInput() says it is used up.
     /// </summary>
-    internal unsafe class ipz72c32f {
+    internal unsafe class Zlib {
 
     /// <summary>
     /// zlib's z_stream; uLong fields are pointer-sized as on Linux.
@@ -51,9 +51,9 @@ namespace nsoftware.core {
     }
 
     /// <summary>
-    /// A stream for raw inflate (no zlib header); a() releases it.
+    /// A stream for raw inflate (no zlib header); FreeInflateStream() releases it.
     /// </summary>
-    internal static z_stream* b() {
+    internal static z_stream* CreateInflateStream() {
       z_stream* strm = Allocate();
       int status = inflateInit2_(strm, -15, zlibVersion(), sizeof(z_stream));
       if (status != 0) {
@@ -64,7 +64,7 @@ namespace nsoftware.core {
     }
 
     /// <exclude/>
-    internal static void a(z_stream* strm) {
+    internal static void FreeInflateStream(z_stream* strm) {
       inflateEnd(strm);
       Marshal.FreeHGlobal((IntPtr) strm);
     }
@@ -72,7 +72,7 @@ namespace nsoftware.core {
     /// <summary>
     /// zlib's message for the last error of a stream.
     /// </summary>
-    internal static string c(z_stream* strm) {
+    internal static string ErrorMessage(z_stream* strm) {
       string result = strm->msg != IntPtr.Zero ? Marshal.PtrToStringAnsi(strm->msg) : "invalid compressed data";
       return result;
     }
@@ -80,7 +80,7 @@ namespace nsoftware.core {
     /// <summary>
     /// CRC-32 of data continued from crc.
     /// </summary>
-    internal static uint a(uint crc, byte[] data, int offset, int length) {
+    internal static uint UpdateCrc(uint crc, byte[] data, int offset, int length) {
       if (length <= 0) {
         return crc;
       }
@@ -109,14 +109,14 @@ namespace nsoftware.core {
     /// <summary>
     /// Compression level, used when deflating starts.
     /// </summary>
-    public void b(int value) {
+    public void SetLevel(int value) {
       level = value;
     }
 
     /// <summary>
     /// Input to deflate.
     /// </summary>
-    public void a(byte[] data, int offset, int length) {
+    public void SetInput(byte[] data, int offset, int length) {
       input = data;
       inputOffset = offset;
       inputLength = length;
@@ -125,7 +125,7 @@ namespace nsoftware.core {
     /// <summary>
     /// Whether all input was taken.
     /// </summary>
-    public bool c() {
+    public bool NeedsInput() {
       bool result = inputLength == 0;
       return result;
     }
@@ -133,14 +133,14 @@ namespace nsoftware.core {
     /// <summary>
     /// No more input follows: the next calls end the deflate data.
     /// </summary>
-    public void d() {
+    public void Finish() {
       flush = Z_FINISH;
     }
 
     /// <summary>
     /// Whether the deflate data is ended and all of it was returned.
     /// </summary>
-    public bool g() {
+    public bool IsFinished() {
       bool result = finished;
       return result;
     }
@@ -148,7 +148,7 @@ namespace nsoftware.core {
     /// <summary>
     /// The next calls return all data for the input taken so far.
     /// </summary>
-    public void e() {
+    public void SyncFlush() {
       if (flush != Z_FINISH) {
         flush = Z_SYNC_FLUSH;
         flushed = false;
@@ -156,9 +156,9 @@ namespace nsoftware.core {
     }
 
     /// <summary>
-    /// Whether the flush asked by e() is complete.
+    /// Whether the flush asked by SyncFlush() is complete.
     /// </summary>
-    public bool h() {
+    public bool IsFlushed() {
       bool result = flushed;
       return result;
     }
@@ -166,7 +166,7 @@ namespace nsoftware.core {
     /// <summary>
     /// Deflates into buffer; returns the count of bytes written.
     /// </summary>
-    public int b(byte[] buffer, int offset, int length) {
+    public int Deflate(byte[] buffer, int offset, int length) {
       if (finished) {
         return 0;
       }

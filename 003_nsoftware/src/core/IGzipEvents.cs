@@ -1,8 +1,8 @@
 namespace nsoftware.core {
 	/// <summary>
 	/// Events of a component (BeginFile, EndFile, Error, Overwrite, Progress), with the members of
-	/// ipz72c32ab.
+	/// IArchiveEvents.
 	/// </summary>
-	interface ipz72c32r : ipz72c32ab {
+	interface IGzipEvents : IArchiveEvents {
 	}
 }

@@ -5,28 +5,28 @@ using nsoftware.core.j2cs;
 
 namespace nsoftware.core {
     /// <summary>
-    /// Error raised by the engine: a code (ab), a message and the exception that caused it.
+    /// Error raised by the engine: a code (errorCode), a message and the exception that caused it.
     /// </summary>
-    internal class ipz72c32ai : Exception {
+    internal class ComponentException : Exception {
 
     /// <summary>
     /// -1 when the error has no code of its own.
     /// </summary>
-    internal int ab = -1;
+    internal int errorCode = -1;
 
     /// <exclude/>
-    public ipz72c32ai(Exception cause) : base(cause.Message, cause) {
+    public ComponentException(Exception cause) : base(cause.Message, cause) {
     }
 
     /// <exclude/>
-    public ipz72c32ai(int code, JString message, Exception cause) : base(JString.Unwrap(message), cause) {
-      ab = code;
+    public ComponentException(int code, JString message, Exception cause) : base(JString.Unwrap(message), cause) {
+      errorCode = code;
     }
 
     /// <summary>
     /// The message.
     /// </summary>
-    public JString a() {
+    public JString GetMessage() {
       JString result = JString.Wrap(Message);
       return result;
     }
@@ -34,7 +34,7 @@ namespace nsoftware.core {
     /// <summary>
     /// The exception that caused this one, or null.
     /// </summary>
-    public Exception b() {
+    public Exception GetCause() {
       Exception result = InnerException;
       return result;
     }
@@ -42,7 +42,7 @@ namespace nsoftware.core {
     /// <summary>
     /// The message of an I/O error.
     /// </summary>
-    public static JString a(IOException ex) {
+    public static JString GetMessage(IOException ex) {
       JString result = JString.Wrap(ex.Message);
       return result;
     }

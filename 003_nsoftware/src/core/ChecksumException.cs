@@ -6,10 +6,10 @@ namespace nsoftware.core {
     /// <summary>
     /// The checksum or the size stored after compressed data does not match the data.
     /// </summary>
-    internal class ipz72c32p : IOException {
+    internal class ChecksumException : IOException {
 
     /// <exclude/>
-    public ipz72c32p(JString message) : base(JString.Unwrap(message)) {
+    public ChecksumException(JString message) : base(JString.Unwrap(message)) {
     }
     }
 

@@ -4,7 +4,7 @@ namespace nsoftware.core {
     /// <summary>
     /// A configuration string: "name=value" sets a value, "name" alone reads it.
     /// </summary>
-    internal class ipz72c32j {
+    internal class ConfigSetting {
 
     JString name;
 
@@ -13,7 +13,7 @@ namespace nsoftware.core {
     bool read;
 
     /// <exclude/>
-    public ipz72c32j(JString setting) {
+    public ConfigSetting(JString setting) {
       int equals = setting.IndexOf("=");
       read = equals == -1;
       if (read) {
@@ -28,7 +28,7 @@ namespace nsoftware.core {
     /// <summary>
     /// Whether the setting has this name (case is ignored).
     /// </summary>
-    public bool a(JString other) {
+    public bool HasName(JString other) {
       bool result = name.EqualsIgnoreCase(JString.Unwrap(other));
       return result;
     }
@@ -36,7 +36,7 @@ namespace nsoftware.core {
     /// <summary>
     /// Whether the value is read rather than set.
     /// </summary>
-    public bool a() {
+    public bool IsRead() {
       bool result = read;
       return result;
     }
@@ -44,7 +44,7 @@ namespace nsoftware.core {
     /// <summary>
     /// The name.
     /// </summary>
-    public JString b() {
+    public JString GetName() {
       JString result = name;
       return result;
     }
@@ -52,7 +52,7 @@ namespace nsoftware.core {
     /// <summary>
     /// The value to set.
     /// </summary>
-    public JString c() {
+    public JString GetValue() {
       JString result = value;
       return result;
     }
@@ -60,7 +60,7 @@ namespace nsoftware.core {
     /// <summary>
     /// The value to set as a boolean: "true" or "1".
     /// </summary>
-    public bool d() {
+    public bool GetBoolValue() {
       bool result = value.EqualsIgnoreCase("true") || value.EqualsString("1");
       return result;
     }

@@ -8,70 +8,70 @@ using nsoftware.core.j2cs;
 
 namespace nsoftware.core {
     /// <summary>
-    /// Abstract Class ipz72c32g.
+    /// Abstract Class ArchiveEngine.
     /// </summary>
-    internal abstract class ipz72c32g : ipz72c32w {
+    internal abstract class ArchiveEngine : ComponentBase {
 
-    protected internal static int bb = 4096;
-    protected internal static char bd = j2cs.JFile.SeparatorChar();
-    protected internal static bool be = '/' == bd;
+    protected internal static int bufferSize = 4096;
+    protected internal static char pathSeparator = j2cs.JFile.SeparatorChar();
+    protected internal static bool separatorIsSlash = '/' == pathSeparator;
 
     protected internal long ay = 0;
 
-    protected internal int az = 0;
+    protected internal int state = 0;
 
-    protected internal j2cs.JString ba = j2cs.JString.Wrap("");
+    protected internal j2cs.JString fileNameEncoding = j2cs.JString.Wrap("");
 
-    protected internal bool d = false;
+    protected internal bool aborted = false;
 
-    internal ipz72c32ab bc = null;
+    internal IArchiveEvents eventSink = null;
 
-    protected internal bool s() {
-      bool busy = az == 2 || az == 3;
+    protected internal bool IsBusy() {
+      bool busy = state == 2 || state == 3;
       return busy;
     }
 
-    protected internal bool bf = true;
+    protected internal bool overwriteExisting = true;
 
-    protected internal bool bg = false;
+    protected internal bool ignoreErrors = false;
 
-    protected internal bool bh = false;
+    protected internal bool overwriteReadonlyFiles = false;
 
     /// <summary>
     /// This property specifies the compression level to use in compression operations.
     /// </summary>
-    protected internal int l = 4;
-    protected internal bool m = false;
+    protected internal int compressionLevel = 4;
+    protected internal bool enableStreaming = false;
 
-    protected internal long bi = 0;
+    protected internal long bytesProcessed = 0;
 
-    protected internal long bj = 0;
+    protected internal long totalBytes = 0;
 
-    protected internal j2cs.JString bk = j2cs.JString.Wrap("");
+    protected internal j2cs.JString archiveFile = j2cs.JString.Wrap("");
 
-    public ipz72c32g(Object owner) : base(owner) {
-      base.d(0);
+    public ArchiveEngine(Object owner) : base(owner) {
+      base.SetHandlerErrorMode(0);
     }
 
     /// <summary>
-    /// Throw a ipz72c32m exception.
+    /// Throw an OperationException.
     /// </summary>
     /// <param name="code">Exception code.</param>
     /// <param name="description">Exception description.</param>
 
-    protected internal void a(int code, j2cs.JString description) {
+    protected internal void ThrowError(int code, j2cs.JString description) {
       Cleanup();
-      throw new ipz72c32m(code, description);
+      throw new OperationException(code, description);
     }
 
     /// <summary>
-    /// Throw a ipz72c32m exception.
+    /// Throw an OperationException.
     /// </summary>
     /// <param name="ex">The exception to throw.</param>
 
-    protected internal void a(IOException ex) {
+    protected internal void ThrowError(IOException ex) {
       Cleanup();
-      throw new ipz72c32m(ex);
+      throw new OperationException(ex);
     }
 
     /// <summary>
@@ -82,11 +82,11 @@ namespace nsoftware.core {
     /// <param name="index">The index of the file.</param>
     /// <param name="file">The file in question.</param>
 
-    protected internal void a(j2cs.JString message, int code, int index, j2cs.JString file) {
-      bool[] handled = new bool[]{bg};
-      a(message, code, index, file, handled);
+    protected internal void ReportFileError(j2cs.JString message, int code, int index, j2cs.JString file) {
+      bool[] handled = new bool[]{ignoreErrors};
+      RaiseError(message, code, index, file, handled);
       if (!handled[0]) {
-        throw new ipz72c32m(code, message);
+        throw new OperationException(code, message);
       }
     }
 
@@ -101,8 +101,8 @@ namespace nsoftware.core {
     /// <remarks>
     /// This property specifies the compression level to use in compression operations.
     /// </remarks>
-    public int p() {
-      int level = l;
+    public int GetCompressionLevel() {
+      int level = compressionLevel;
       return level;
     }
 
@@ -112,69 +112,69 @@ namespace nsoftware.core {
     /// <remarks>
     /// This property specifies the compression level to use in compression operations.
     /// </remarks>
-    public void b(int level) {
-      l = level;
-      if (l < 0) {
-        l = 0;
+    public void SetCompressionLevel(int level) {
+      compressionLevel = level;
+      if (compressionLevel < 0) {
+        compressionLevel = 0;
       }
-      if (l > 6) {
-        l = 6;
+      if (compressionLevel > 6) {
+        compressionLevel = 6;
       }
     }
 
     /// <summary>
     /// This property determines whether data is passed to the progress event as it is processed.
     /// </summary>
-    public void a(bool enable) {
-      if (s()) {
-        a(125, j2cs.JString.Wrap("Component is busy."));
+    public void SetEnableStreaming(bool enable) {
+      if (IsBusy()) {
+        ThrowError(125, j2cs.JString.Wrap("Component is busy."));
       }
-      m = enable;
+      enableStreaming = enable;
     }
 
     /// <summary>
     /// This property determines whether data is passed to the progress event as it is processed.
     /// </summary>
-    public bool n() {
-      bool enabled = m;
+    public bool GetEnableStreaming() {
+      bool enabled = enableStreaming;
       return enabled;
     }
 
     /// <summary>
     /// This property specifies the character encoding used for file names in the archive.
     /// </summary>
-    protected internal void k(j2cs.JString encoding) {
-      ba = encoding;
+    protected internal void SetFileNameEncoding(j2cs.JString encoding) {
+      fileNameEncoding = encoding;
     }
 
     /// <summary>
     /// This property specifies the name of the archive file.
     /// </summary>
-    public virtual void o(j2cs.JString archive) {
-      if (s()) {
-        a(125, j2cs.JString.Wrap("Component is busy."));
+    public virtual void SetArchiveFile(j2cs.JString archive) {
+      if (IsBusy()) {
+        ThrowError(125, j2cs.JString.Wrap("Component is busy."));
       }
-      bk = archive;
+      archiveFile = archive;
     }
 
     /// <summary>
     /// This property specifies the name of the archive file.
     /// </summary>
-    public j2cs.JString q() {
-      j2cs.JString archive = bk;
+    public j2cs.JString GetArchiveFile() {
+      j2cs.JString archive = archiveFile;
       return archive;
     }
 
     /// <summary>
     /// This method interrupts the current processing in order to allow the application to respond.
     /// </summary>
-    public virtual void r() {
-      d = true;
+    public virtual void Abort() {
+      aborted = true;
     }
 
 
 
-    internal bool a(j2cs.JString[] paths, int index) {
+    internal bool PrepareTargetFile(j2cs.JString[] paths, int index) {
       bool overwrite = false;
       j2cs.JString original = paths[0];
       j2cs.JFile file = new j2cs.JFile(j2cs.JString.Unwrap(paths[0]));
@@ -182,20 +182,20 @@ namespace nsoftware.core {
         overwrite = true;
       }
       else {
-        bool[] allow = new bool[]{bf};
-        a(paths, allow);
+        bool[] allow = new bool[]{overwriteExisting};
+        RaiseOverwrite(paths, allow);
         overwrite = !original.EqualsString(j2cs.JString.Unwrap(paths[0])) || allow[0];
       }
       file = new j2cs.JFile(j2cs.JString.Unwrap(paths[0]));
       if (file.Exists()) {
         if (overwrite && ((System.IO.File.GetAttributes(j2cs.JString.Unwrap(paths[0])) & FileAttributes.ReadOnly) == FileAttributes.ReadOnly)) {
-          if (bh) {
+          if (overwriteReadonlyFiles) {
             System.IO.File.SetAttributes(j2cs.JString.Unwrap(paths[0]), System.IO.File.GetAttributes(j2cs.JString.Unwrap(paths[0])) & ~(FileAttributes.ReadOnly));
             file.Delete();
           }
           else {
             overwrite = false;
-            a(j2cs.JString.Concat(j2cs.JString.Concat(j2cs.JString.Wrap("File "), paths[0]), j2cs.JString.Wrap(" exists and is readonly.")), 112, index, paths[0]);
+            ReportFileError(j2cs.JString.Concat(j2cs.JString.Concat(j2cs.JString.Wrap("File "), paths[0]), j2cs.JString.Wrap(" exists and is readonly.")), 112, index, paths[0]);
           }
         }
       }
@@ -206,38 +206,38 @@ namespace nsoftware.core {
           stream.Close();
         }
         catch (IOException ex) {
-          a(j2cs.JString.Concat(j2cs.JString.Wrap("Unable to write file: "), ipz72c32ai.a(ex)), 112, index, paths[0]);
+          ReportFileError(j2cs.JString.Concat(j2cs.JString.Wrap("Unable to write file: "), ComponentException.GetMessage(ex)), 112, index, paths[0]);
           result = false;
         }
       }
       return result;
     }
 
-    protected internal virtual bool o() {
-      if (s()) {
-        a(125, j2cs.JString.Wrap("Component is busy."));
+    protected internal virtual bool PrepareOutput() {
+      if (IsBusy()) {
+        ThrowError(125, j2cs.JString.Wrap("Component is busy."));
       }
-      bi = 0;
-      d = false;
+      bytesProcessed = 0;
+      aborted = false;
       bool created, result;
-      if (bk.EqualsString("")) {
-        if (!m) {
-          a(119, j2cs.JString.Wrap("No output would be produced. Specify an archive or enable streaming."));
+      if (archiveFile.EqualsString("")) {
+        if (!enableStreaming) {
+          ThrowError(119, j2cs.JString.Wrap("No output would be produced. Specify an archive or enable streaming."));
         }
         result = true;
       }
       else {
         try {
-          j2cs.JString[] paths = new j2cs.JString[]{bk};
-          created = a(paths, 0);
-          bk = paths[0];
+          j2cs.JString[] paths = new j2cs.JString[]{archiveFile};
+          created = PrepareTargetFile(paths, 0);
+          archiveFile = paths[0];
           if (created) {
-            e(bk);
+            CreateParentDirectories(archiveFile);
           }
           result = created;
         }
         catch (IOException ex) {
-          a(ex);
+          ThrowError(ex);
           result = false;
         }
       }
@@ -247,8 +247,8 @@ namespace nsoftware.core {
 
 
     /// <exclude/>
-    protected internal void e(j2cs.JString path) {
-      j2cs.JString directory = g(path);
+    protected internal void CreateParentDirectories(j2cs.JString path) {
+      j2cs.JString directory = GetDirectoryName(path);
       if (directory == null || directory.Length() == 0) {
         return;
       }
@@ -256,61 +256,61 @@ namespace nsoftware.core {
       if (!folder.Exists()) {
         bool created = new j2cs.JFile(j2cs.JString.Unwrap(directory)).Mkdirs();
         if (!created) {
-          a(113, j2cs.JString.Wrap("Failed to create necessary directories."));
+          ThrowError(113, j2cs.JString.Wrap("Failed to create necessary directories."));
         }
       }
     }
 
 
 
-    internal bool a(j2cs.JString target, j2cs.JString entryName, j2cs.JStream source, long time, int index) {
+    internal bool ExtractToFile(j2cs.JString target, j2cs.JString entryName, j2cs.JStream source, long time, int index) {
       bool result;
-      if (target.EqualsString("") && !m) {
+      if (target.EqualsString("") && !enableStreaming) {
         result = false;
       }
       else {
         j2cs.FileOutputStream output = null;
         if (!target.EqualsString("")) {
-          if (!bk.EqualsString("") && new j2cs.JFile(j2cs.JString.Unwrap(target)).GetAbsolutePath().EqualsString(j2cs.JString.Unwrap(new j2cs.JFile(j2cs.JString.Unwrap(bk)).GetAbsolutePath()))) {
+          if (!archiveFile.EqualsString("") && new j2cs.JFile(j2cs.JString.Unwrap(target)).GetAbsolutePath().EqualsString(j2cs.JString.Unwrap(new j2cs.JFile(j2cs.JString.Unwrap(archiveFile)).GetAbsolutePath()))) {
             throw new IOException("Archive may not be overwritten when decompressing.");
           }
           j2cs.JString[] paths = new j2cs.JString[]{target};
-          if (!a(paths, index)) {
+          if (!PrepareTargetFile(paths, index)) {
             return false;
           }
           target = paths[0];
           output = new j2cs.FileOutputStream(j2cs.JString.Unwrap(target));
         }
-        byte[] buffer = new byte[bb];
+        byte[] buffer = new byte[bufferSize];
         int count;
         bool dated;
         try {
-          while ((count = source.Read(buffer, 0, buffer.Length)) > 0 && !d) {
-            if (source is ipz72c32t) {
-              bi = ((ipz72c32t) source).m();
+          while ((count = source.Read(buffer, 0, buffer.Length)) > 0 && !aborted) {
+            if (source is GzipInputStream) {
+              bytesProcessed = ((GzipInputStream) source).GetPosition();
             }
             else {
-              bi += count;
+              bytesProcessed += count;
             }
-            if (m) {
-              a(buffer, count, entryName, bi);
+            if (enableStreaming) {
+              ReportProgress(buffer, count, entryName, bytesProcessed);
             }
             else {
-              a(null, 0, entryName, bi);
+              ReportProgress(null, 0, entryName, bytesProcessed);
             }
             if (output != null) {
               output.Write(buffer, 0, count);
             }
-            e(0);
+            Pause(0);
           }
           try {
-            if (!(source is ipz72c32t)) {
+            if (!(source is GzipInputStream)) {
               source.Close();
             }
           }
-          catch (ipz72c32p) {
-            if (!d) {
-              a(j2cs.JString.Wrap("The CRC checksum is incorrect."), 1, index, target);
+          catch (ChecksumException) {
+            if (!aborted) {
+              ReportFileError(j2cs.JString.Wrap("The CRC checksum is incorrect."), 1, index, target);
             }
           }
         }
@@ -321,7 +321,7 @@ namespace nsoftware.core {
         }
         if (!target.EqualsString("")) {
           output.Close();
-          if (d) {
+          if (aborted) {
             try {
               new j2cs.JFile(j2cs.JString.Unwrap(target)).Delete();
             }
@@ -331,7 +331,7 @@ namespace nsoftware.core {
           else {
             dated = new j2cs.JFile(j2cs.JString.Unwrap(target)).SetLastModified(time);
             if (!dated) {
-              a(j2cs.JString.Wrap("Unable to set file date."), 2, index, target);
+              ReportFileError(j2cs.JString.Wrap("Unable to set file date."), 2, index, target);
             }
           }
         }
@@ -341,103 +341,103 @@ namespace nsoftware.core {
     }
 
     /// <exclude/>
-    protected internal override j2cs.JString i(ipz72c32j option) {
+    protected internal override j2cs.JString HandleConfigSetting(ConfigSetting option) {
       j2cs.JString value;
-      if (option.a(j2cs.JString.Wrap("encoding"))) {
-        if (option.a()) {
-          value = ba;
+      if (option.HasName(j2cs.JString.Wrap("encoding"))) {
+        if (option.IsRead()) {
+          value = fileNameEncoding;
         }
         else {
-          k(option.c());
+          SetFileNameEncoding(option.GetValue());
           value = j2cs.JString.Wrap("");
         }
       }
-      else if (option.a(j2cs.JString.Wrap("overwritereadonlyfiles"))) {
-        if (option.a()) {
-          value = j2cs.JString.Wrap(string.Concat("", bh));
+      else if (option.HasName(j2cs.JString.Wrap("overwritereadonlyfiles"))) {
+        if (option.IsRead()) {
+          value = j2cs.JString.Wrap(string.Concat("", overwriteReadonlyFiles));
         }
         else {
-          bh = option.d();
+          overwriteReadonlyFiles = option.GetBoolValue();
           value = j2cs.JString.Wrap("");
         }
       }
       else {
-        value = base.i(option);
+        value = base.HandleConfigSetting(option);
       }
       return value;
     }
 
     /// <exclude/>
-    public void a(byte[] data, int length, j2cs.JString name, long position) {
+    public void ReportProgress(byte[] data, int length, j2cs.JString name, long position) {
       long percent = 0;
-      if (bj != 0) {
-        percent = 100 * position / bj;
+      if (totalBytes != 0) {
+        percent = 100 * position / totalBytes;
       }
       if (length != 0 && length < data.Length) {
         byte[] part = new byte[length];
         System.Array.Copy(data, 0, part, 0, length);
-        a(part, name, position, (int) percent);
+        RaiseProgress(part, name, position, (int) percent);
       }
       else {
-        a(data, name, position, (int) percent);
+        RaiseProgress(data, name, position, (int) percent);
       }
     }
 
     /// <exclude/>
-    protected internal virtual void a(byte[] data, j2cs.JString name, long position, int percent) {
-      if (bc != null) {
-        bc.a(data, name, position, percent);
+    protected internal virtual void RaiseProgress(byte[] data, j2cs.JString name, long position, int percent) {
+      if (eventSink != null) {
+        eventSink.FireProgress(data, name, position, percent);
       }
     }
 
     /// <exclude/>
-    public void a(j2cs.JString[] paths, bool[] overwrite) {
-      if (bc != null) {
-        bc.a(paths, overwrite);
+    public void RaiseOverwrite(j2cs.JString[] paths, bool[] overwrite) {
+      if (eventSink != null) {
+        eventSink.FireOverwrite(paths, overwrite);
       }
     }
 
     /// <exclude/>
-    public void a(j2cs.JString message, int code, int index, j2cs.JString file, bool[] handled) {
-      if (bc != null) {
-        bc.a(message, code, index, file, handled);
+    public void RaiseError(j2cs.JString message, int code, int index, j2cs.JString file, bool[] handled) {
+      if (eventSink != null) {
+        eventSink.FireError(message, code, index, file, handled);
       }
     }
 
     /// <exclude/>
-    public void c(int index) {
-      if (bc != null) {
-        bc.a(index);
+    public void RaiseBeginFile(int index) {
+      if (eventSink != null) {
+        eventSink.FireBeginFile(index);
       }
     }
 
     /// <exclude/>
-    public void a(int index) {
-      if (bc != null) {
-        bc.b(index);
+    public void RaiseEndFile(int index) {
+      if (eventSink != null) {
+        eventSink.FireEndFile(index);
       }
     }
 
 
     /// <exclude/>
-    protected internal j2cs.JString i(j2cs.JString path) {
-      j2cs.JString result = path.Replace('/', bd);
+    protected internal j2cs.JString ToLocalPath(j2cs.JString path) {
+      j2cs.JString result = path.Replace('/', pathSeparator);
       return result;
     }
 
     /// <exclude/>
-    protected internal j2cs.JString f(j2cs.JString path) {
+    protected internal j2cs.JString ToArchivePath(j2cs.JString path) {
       int colon = path.LastIndexOf(Convert.ToChar(':'));
       if (colon != -1) {
         path = j2cs.JString.Wrap(path.Substring(colon + 1));
       }
-      j2cs.JString result = path.Replace(bd, '/');
+      j2cs.JString result = path.Replace(pathSeparator, '/');
       return result;
     }
 
     /// <exclude/>
-    protected internal j2cs.JString g(j2cs.JString path) {
-      int separator = j(path);
+    protected internal j2cs.JString GetDirectoryName(j2cs.JString path) {
+      int separator = LastSeparatorIndex(path);
       j2cs.JString result;
       if (separator == 0) {
         result = j2cs.JString.Wrap(path.Substring(0, 1));
@@ -455,8 +455,8 @@ namespace nsoftware.core {
     }
 
     /// <exclude/>
-    protected internal j2cs.JString h(j2cs.JString path) {
-      int separator = j(path);
+    protected internal j2cs.JString GetFileName(j2cs.JString path) {
+      int separator = LastSeparatorIndex(path);
       j2cs.JString result;
       if (separator == -1) {
         result = path;
@@ -468,7 +468,7 @@ namespace nsoftware.core {
     }
 
     /// <exclude/>
-    protected internal int j(j2cs.JString path) {
+    protected internal int LastSeparatorIndex(j2cs.JString path) {
       int backslash = path.LastIndexOf('\\');
       int slash = path.LastIndexOf('/');
       if (backslash > slash) {
