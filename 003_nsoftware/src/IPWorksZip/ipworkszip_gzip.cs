@@ -176,8 +176,7 @@ byte[] result = _DataB;
 return (result);
  } }
     public string Data { get {
-    string ret = nsoftware.core.j2cs.ByteStrings.FromBytes(DataB);
-    return ret;
+    return nsoftware.core.j2cs.ByteStrings.FromBytes(DataB);
   } }
 internal string _Filename;
 public string Filename { get {
@@ -605,8 +604,7 @@ private static bool FromLocalHost(){
     public string ArchiveFile {
       get {
         // Properties forward to obj; a null string is passed through as a null JString.
-        string ret = JString.Unwrap(obj.GetArchiveFile());
-        return ret;
+        return JString.Unwrap(obj.GetArchiveFile());
       }
       set {
         try {
@@ -624,8 +622,7 @@ private static bool FromLocalHost(){
     [DefaultValue(4)]
     public int CompressionLevel {
       get {
-        int ret = obj.GetCompressionLevel();
-        return ret;
+        return obj.GetCompressionLevel();
       }
       set {
         try {
@@ -640,8 +637,7 @@ private static bool FromLocalHost(){
     [DefaultValue(false)]
     public bool EnableStreaming {
       get {
-        bool ret = obj.GetEnableStreaming();
-        return ret;
+        return obj.GetEnableStreaming();
       }
       set {
         try {
@@ -656,8 +652,7 @@ private static bool FromLocalHost(){
     [DefaultValue("")]
     public string ExtractToPath {
       get {
-        string ret = JString.Unwrap(obj.GetExtractToPath());
-        return ret;
+        return JString.Unwrap(obj.GetExtractToPath());
       }
       set {
         try {
@@ -675,16 +670,14 @@ private static bool FromLocalHost(){
     [DefaultValue(0)]
     public long FileCompressedDate {
       get {
-        long ret = obj.GetFileCompressedDate();
-        return ret;
+        return obj.GetFileCompressedDate();
       }
     }
 
     [DefaultValue("")]
     public string FileCompressedName {
       get {
-        string ret = JString.Unwrap(obj.GetFileCompressedName());
-        return ret;
+        return JString.Unwrap(obj.GetFileCompressedName());
       }
       set {
         try {
@@ -699,8 +692,7 @@ private static bool FromLocalHost(){
     [DefaultValue("")]
     public string FileDecompressedName {
       get {
-        string ret = JString.Unwrap(obj.GetFileDecompressedName());
-        return ret;
+        return JString.Unwrap(obj.GetFileDecompressedName());
       }
       set {
         try {
@@ -715,8 +707,7 @@ private static bool FromLocalHost(){
     [DefaultValue(false)]
     public bool HasMoreData {
       get {
-        bool ret = obj.HasMoreData();
-        return ret;
+        return obj.HasMoreData();
       }
     }
 

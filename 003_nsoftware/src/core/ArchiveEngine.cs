@@ -27,8 +27,7 @@ namespace nsoftware.core {
     internal IArchiveEvents eventSink = null;
 
     protected internal bool IsBusy() {
-      bool busy = state == 2 || state == 3;
-      return busy;
+      return state == 2 || state == 3;
     }
 
     protected internal bool overwriteExisting = true;
@@ -102,8 +101,7 @@ namespace nsoftware.core {
     /// This property specifies the compression level to use in compression operations.
     /// </remarks>
     public int GetCompressionLevel() {
-      int level = compressionLevel;
-      return level;
+      return compressionLevel;
     }
 
     /// <summary>
@@ -136,8 +134,7 @@ namespace nsoftware.core {
     /// This property determines whether data is passed to the progress event as it is processed.
     /// </summary>
     public bool GetEnableStreaming() {
-      bool enabled = enableStreaming;
-      return enabled;
+      return enableStreaming;
     }
 
     /// <summary>
@@ -161,8 +158,7 @@ namespace nsoftware.core {
     /// This property specifies the name of the archive file.
     /// </summary>
     public j2cs.JString GetArchiveFile() {
-      j2cs.JString archive = archiveFile;
-      return archive;
+      return archiveFile;
     }
 
     /// <summary>
@@ -421,8 +417,7 @@ namespace nsoftware.core {
 
     /// <exclude/>
     protected internal j2cs.JString ToLocalPath(j2cs.JString path) {
-      j2cs.JString result = path.Replace('/', pathSeparator);
-      return result;
+      return path.Replace('/', pathSeparator);
     }
 
     /// <exclude/>
@@ -431,8 +426,7 @@ namespace nsoftware.core {
       if (colon != -1) {
         path = j2cs.JString.Wrap(path.Substring(colon + 1));
       }
-      j2cs.JString result = path.Replace(pathSeparator, '/');
-      return result;
+      return path.Replace(pathSeparator, '/');
     }
 
     /// <exclude/>
@@ -474,8 +468,7 @@ namespace nsoftware.core {
       if (backslash > slash) {
         slash = backslash;
       }
-      int result = slash;
-      return result;
+      return slash;
     }
 
     }

@@ -32,8 +32,7 @@ namespace nsoftware.core {
     /// Whether an exception thrown by an event handler is dropped.
     /// </summary>
     public bool DropsHandlerErrors() {
-      bool result = handlerErrors != 0;
-      return result;
+      return handlerErrors != 0;
     }
 
     /// <summary>
@@ -48,8 +47,7 @@ namespace nsoftware.core {
     /// The error kept for the next operation, or null.
     /// </summary>
     public ComponentException GetPendingError() {
-      ComponentException result = pendingError;
-      return result;
+      return pendingError;
     }
 
     /// <summary>
@@ -63,8 +61,7 @@ namespace nsoftware.core {
     /// Config: "name=value" sets a setting and returns "", "name" returns its value.
     /// </summary>
     public JString Config(JString setting) {
-      JString result = HandleConfigSetting(new ConfigSetting(setting));
-      return result;
+      return HandleConfigSetting(new ConfigSetting(setting));
     }
 
     /// <summary>

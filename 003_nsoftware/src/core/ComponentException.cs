@@ -27,24 +27,21 @@ namespace nsoftware.core {
     /// The message.
     /// </summary>
     public JString GetMessage() {
-      JString result = JString.Wrap(Message);
-      return result;
+      return JString.Wrap(Message);
     }
 
     /// <summary>
     /// The exception that caused this one, or null.
     /// </summary>
     public Exception GetCause() {
-      Exception result = InnerException;
-      return result;
+      return InnerException;
     }
 
     /// <summary>
     /// The message of an I/O error.
     /// </summary>
     public static JString GetMessage(IOException ex) {
-      JString result = JString.Wrap(ex.Message);
-      return result;
+      return JString.Wrap(ex.Message);
     }
     }
 

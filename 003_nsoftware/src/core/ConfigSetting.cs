@@ -29,40 +29,35 @@ namespace nsoftware.core {
     /// Whether the setting has this name (case is ignored).
     /// </summary>
     public bool HasName(JString other) {
-      bool result = name.EqualsIgnoreCase(JString.Unwrap(other));
-      return result;
+      return name.EqualsIgnoreCase(JString.Unwrap(other));
     }
 
     /// <summary>
     /// Whether the value is read rather than set.
     /// </summary>
     public bool IsRead() {
-      bool result = read;
-      return result;
+      return read;
     }
 
     /// <summary>
     /// The name.
     /// </summary>
     public JString GetName() {
-      JString result = name;
-      return result;
+      return name;
     }
 
     /// <summary>
     /// The value to set.
     /// </summary>
     public JString GetValue() {
-      JString result = value;
-      return result;
+      return value;
     }
 
     /// <summary>
     /// The value to set as a boolean: "true" or "1".
     /// </summary>
     public bool GetBoolValue() {
-      bool result = value.EqualsIgnoreCase("true") || value.EqualsString("1");
-      return result;
+      return value.EqualsIgnoreCase("true") || value.EqualsString("1");
     }
     }
 

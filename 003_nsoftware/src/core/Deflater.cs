@@ -44,8 +44,7 @@ namespace nsoftware.core {
       if (count > 0) {
         destination.WriteOutput(buffer, 0, count);
       }
-      int result = count;
-      return result;
+      return count;
     }
 
     /// <exclude/>

@@ -42,8 +42,7 @@ namespace nsoftware.core {
     /// Name of the file as stored in the archive.
     /// </summary>
     public j2cs.JString GetFileCompressedName() {
-      j2cs.JString name = entryName;
-      return name;
+      return entryName;
     }
 
     /// <summary>
@@ -60,8 +59,7 @@ namespace nsoftware.core {
     /// Local file that is compressed, or that receives the decompressed data.
     /// </summary>
     public j2cs.JString GetFileDecompressedName() {
-      j2cs.JString path = filePath;
-      return path;
+      return filePath;
     }
 
     /// <summary>
@@ -108,8 +106,7 @@ namespace nsoftware.core {
     /// </summary>
     public bool HasMoreData() {
       OpenArchive();
-      bool hasEntry = archiveStream != null ? archiveStream.HasNextMember() : false;
-      return hasEntry;
+      return archiveStream != null ? archiveStream.HasNextMember() : false;
     }
 
     /// <summary>
@@ -146,8 +143,7 @@ namespace nsoftware.core {
     /// Directory that extracted files are written to.
     /// </summary>
     public j2cs.JString GetExtractToPath() {
-      j2cs.JString path = extractToPath;
-      return path;
+      return extractToPath;
     }
 
     /// <exclude/>
@@ -168,8 +164,7 @@ namespace nsoftware.core {
     /// This property gives the modification time of the current entry.
     /// </summary>
     public long GetFileCompressedDate() {
-      long time = j2cs.JavaDate.FromJavaTime(entryDate);
-      return time;
+      return j2cs.JavaDate.FromJavaTime(entryDate);
     }
 
     /// <summary>
@@ -354,8 +349,7 @@ namespace nsoftware.core {
       else if (archiveFile.Length() > 4 && archiveFile.Substring(archiveFile.Length() - 3).Equals(".gz")) {
         name = j2cs.JString.Wrap(archiveFile.Substring(0, archiveFile.Length() - 3));
       }
-      j2cs.JString result = GetFileName(name);
-      return result;
+      return GetFileName(name);
     }
 
     j2cs.JString DefaultOutputName() {
@@ -367,8 +361,7 @@ namespace nsoftware.core {
         name = j2cs.JString.Wrap(archiveFile.Substring(0, archiveFile.Length() - 3) + "." + entryIndex);
       }
       name = GetFileName(name);
-      j2cs.JString result = name;
-      return result;
+      return name;
     }
 
 

@@ -48,8 +48,7 @@ namespace nsoftware.core {
     }
 
     uint NextInt() {
-      uint result = (uint) (Next() | Next() << 8 | Next() << 16 | Next() << 24);
-      return result;
+      return (uint) (Next() | Next() << 8 | Next() << 16 | Next() << 24);
     }
 
     byte[] NextText() {
@@ -58,8 +57,7 @@ namespace nsoftware.core {
       while ((value = Next()) != 0) {
         text.WriteByte((byte) value);
       }
-      byte[] result = text.ToArray();
-      return result;
+      return text.ToArray();
     }
 
     /// <summary>
@@ -69,8 +67,7 @@ namespace nsoftware.core {
       if (state == 1 || state == 2) {
         return true;
       }
-      bool result = input.Available() > 0;
-      return result;
+      return input.Available() > 0;
     }
 
     /// <summary>
@@ -112,24 +109,21 @@ namespace nsoftware.core {
       if (state == 0) {
         throw new EndOfStreamException("No more entries in the archive.");
       }
-      long result = date;
-      return result;
+      return date;
     }
 
     /// <summary>
     /// File name of the member.
     /// </summary>
     public JString GetFileName() {
-      JString result = name;
-      return result;
+      return name;
     }
 
     /// <summary>
     /// Count of archive bytes read so far.
     /// </summary>
     public long GetPosition() {
-      long result = position;
-      return result;
+      return position;
     }
 
     /// <summary>

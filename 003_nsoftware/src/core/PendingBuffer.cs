@@ -71,8 +71,7 @@ namespace nsoftware.core {
 
     /// <exclude/>
     public bool IsEmpty() {
-      bool empty = end == 0;
-      return empty;
+      return end == 0;
     }
 
     /// <exclude/>

@@ -73,8 +73,7 @@ namespace nsoftware.core {
     /// zlib's message for the last error of a stream.
     /// </summary>
     internal static string ErrorMessage(z_stream* strm) {
-      string result = strm->msg != IntPtr.Zero ? Marshal.PtrToStringAnsi(strm->msg) : "invalid compressed data";
-      return result;
+      return strm->msg != IntPtr.Zero ? Marshal.PtrToStringAnsi(strm->msg) : "invalid compressed data";
     }
 
     /// <summary>
@@ -85,8 +84,7 @@ namespace nsoftware.core {
         return crc;
       }
       fixed (byte* start = data) {
-        uint result = (uint) crc32((UIntPtr) crc, start + offset, (uint) length);
-        return result;
+        return (uint) crc32((UIntPtr) crc, start + offset, (uint) length);
       }
     }
 
@@ -126,8 +124,7 @@ namespace nsoftware.core {
     /// Whether all input was taken.
     /// </summary>
     public bool NeedsInput() {
-      bool result = inputLength == 0;
-      return result;
+      return inputLength == 0;
     }
 
     /// <summary>
@@ -141,8 +138,7 @@ namespace nsoftware.core {
     /// Whether the deflate data is ended and all of it was returned.
     /// </summary>
     public bool IsFinished() {
-      bool result = finished;
-      return result;
+      return finished;
     }
 
     /// <summary>
@@ -159,8 +155,7 @@ namespace nsoftware.core {
     /// Whether the flush asked by SyncFlush() is complete.
     /// </summary>
     public bool IsFlushed() {
-      bool result = flushed;
-      return result;
+      return flushed;
     }
 
     /// <summary>
@@ -205,8 +200,7 @@ namespace nsoftware.core {
         flushed = true;
         flush = Z_NO_FLUSH;
       }
-      int result = count;
-      return result;
+      return count;
     }
     }
 

@@ -9,14 +9,12 @@ namespace nsoftware.core.j2cs
     /// </summary>
     public static byte[] ToBytes (string value)
     {
-      byte[] result = nsoftware.core.ipz72c32e.b(JString.Wrap(value));
-      return result;
+      return nsoftware.core.ipz72c32e.b(JString.Wrap(value));
     }
 
     public static string FromBytes(byte[] value)
     {
-      string result = JString.Unwrap(nsoftware.core.ipz72c32e.a(value));
-      return result;
+      return JString.Unwrap(nsoftware.core.ipz72c32e.a(value));
     }
   }
 }

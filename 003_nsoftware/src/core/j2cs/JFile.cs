@@ -60,7 +60,7 @@ namespace nsoftware.core.j2cs {
       }
     }
 
-    internal long LastModified() { long result = JavaDate.ToJavaTime(info.LastWriteTime.Ticks);  return result; }
+    internal long LastModified() { return JavaDate.ToJavaTime(info.LastWriteTime.Ticks); }
 
     /// <summary>
     /// Only IOException gives false; other exceptions propagate.
@@ -84,8 +84,7 @@ namespace nsoftware.core.j2cs {
     internal JString GetAbsolutePath() {
       if((Object)info == null)
       throw notFound;
-      JString result = JString.Wrap(info.FullName);
-      return result;
+      return JString.Wrap(info.FullName);
     }
 
     internal bool IsDirectory() { bool result; if((Object)info == null) result = false; else result = Directory.Exists(info.FullName);  return result; }
@@ -102,7 +101,7 @@ namespace nsoftware.core.j2cs {
       return true;
     }
 
-    internal static char SeparatorChar() { char result = Path.DirectorySeparatorChar;  return result; }
+    internal static char SeparatorChar() { return Path.DirectorySeparatorChar; }
 
   }
 }

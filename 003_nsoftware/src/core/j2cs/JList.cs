@@ -21,8 +21,7 @@ namespace nsoftware.core.j2cs {
         builder.Append(items[i].ToString());
       }
       builder.Append(']');
-      String result = builder.ToString();
-      return result;
+      return builder.ToString();
     }
   }
 }

@@ -15,19 +15,19 @@ namespace nsoftware.core.j2cs {
     /// </summary>
     internal JStream() { stream = new MemoryStream(); }
 
-    public static System.IO.Stream GetStream(JStream source) { System.IO.Stream result = source.stream; return result; }
+    public static System.IO.Stream GetStream(JStream source) { return source.stream; }
 
     /// <summary>
     /// Needs a seekable stream; lengths above int.MaxValue overflow the cast.
     /// </summary>
-    public virtual int Available() { int result = (int)(stream.Length - stream.Position);  return result; }
+    public virtual int Available() { return (int)(stream.Length - stream.Position); }
 
-    public virtual int Read() { int result = stream.ReadByte();  return result; }
+    public virtual int Read() { return stream.ReadByte(); }
 
     /// <summary>
     /// A count of 0 also yields -1, since it is reported the same as end of stream.
     /// </summary>
-    public virtual int Read(byte[] buffer, int offset, int count) { int read = stream.Read(buffer, offset, count); int result = (read == 0 ? -1 : read);  return result; }
+    public virtual int Read(byte[] buffer, int offset, int count) { int read = stream.Read(buffer, offset, count); return (read == 0 ? -1 : read); }
 
     public virtual void Write(byte[] buffer, int offset, int count) { stream.Write(buffer, offset, count); }
 

@@ -21,16 +21,15 @@ namespace nsoftware.core.j2cs {
     /// than requested.
     /// </summary>
     public override int Read(byte[] data, int offset, int length) { int result; if(count > 0)result = this.ReadBuffered(data, offset, length); else result = base.Read(data, offset, length); return result; }
-    public override int Available() { int result = count + base.Available();  return result; }
+    public override int Available() { return count + base.Available(); }
 
-    private int ReadBuffered() { count--; int result = buffer[position++]; return result; }
+    private int ReadBuffered() { count--; return buffer[position++]; }
     private int ReadBuffered(byte[] data, int offset, int length) {
       length = System.Math.Min(count, length);
       System.Array.Copy(buffer, position, data, offset, length);
       position += length;
       count -= length;
-      int result = length;
-      return result;
+      return length;
     }
 
     /// <summary>
@@ -44,8 +43,7 @@ namespace nsoftware.core.j2cs {
       // Java's PushbackInputStream.
       System.Array.Copy(data, offset, buffer, count, length);
       count += length;
-      int result = length;
-      return result;
+      return length;
     }
   }
 }
